@@ -106,9 +106,9 @@ Public Class [Global]
             Dim aExtension As String = Path.GetExtension(HttpContext.Current.Request.Path)
             ' Path.GetExtension returns "" for extensionless paths, so those keep their default
             ' caching.
-            If aExtension.EndsWith(".aspx", True, Globalization.CultureInfo.InvariantCulture) _
-            Or aExtension.EndsWith(".ashx", True, Globalization.CultureInfo.InvariantCulture) _
-            Or aExtension.EndsWith(".xml", True, Globalization.CultureInfo.InvariantCulture) Then
+            If aExtension.EndsWith(".aspx", True, System.Globalization.CultureInfo.InvariantCulture) _
+            Or aExtension.EndsWith(".ashx", True, System.Globalization.CultureInfo.InvariantCulture) _
+            Or aExtension.EndsWith(".xml", True, System.Globalization.CultureInfo.InvariantCulture) Then
                 'Page.Response control the cache of a page
                 'if we set the cache ability to public it is saved on client side
                 'further Data as Expires etc may be ignored by proxies.
@@ -128,7 +128,7 @@ Public Class [Global]
         Dim aExtension As String = Path.GetExtension(HttpContext.Current.Request.Path)
         ' Only .aspx requests run the database checks. .ashx and .xml requests still get the
         ' no-cache headers.
-        If aExtension.EndsWith(".aspx", True, Globalization.CultureInfo.InvariantCulture) = False Then
+        If aExtension.EndsWith(".aspx", True, System.Globalization.CultureInfo.InvariantCulture) = False Then
             'exit if page is not a aspx page
             Exit Sub
         End If
