@@ -6,6 +6,8 @@ Public Class Browser
 
     Private ReadOnly pCookies As New Dictionary(Of String, String)
     Public Last As SiteHost.Answer
+    ''' <summary>Where set, the requests run this page class of the tests (SiteHost.RunPage).</summary>
+    Public PageType As String
 
     Private Function Send(verb As String, url As String, body As Byte(), contentType As String) As SiteHost.Answer
         Dim parts() As String = url.Split(New Char() {"?"c}, 2)
@@ -13,7 +15,8 @@ Public Class Browser
         If pCookies.Count > 0 Then headers("Cookie") = String.Join("; ", pCookies.Select(Function(c) c.Key & "=" & c.Value))
         If contentType IsNot Nothing Then headers("Content-Type") = contentType
         If body IsNot Nothing Then headers("Content-Length") = body.Length.ToString
-        Last = SiteHost.Current.Request(verb, parts(0), If(parts.Length > 1, parts(1), ""), body, headers)
+        Dim query As String = If(parts.Length > 1, parts(1), "")
+        Last = If(PageType Is Nothing, SiteHost.Current.Request(verb, parts(0), query, body, headers), SiteHost.Current.RunPage(PageType, verb, query, body, headers))
         For Each c As String In Last.Cookies
             pCookies(c.Split("="c)(0)) = c.Substring(c.IndexOf("=") + 1)
         Next

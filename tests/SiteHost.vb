@@ -82,6 +82,10 @@ Public Class SiteHost
         Public Overrides Sub EndOfRequest()
             Answer.Body = pOut.ToArray
         End Sub
+        Friend Function Finish() As Answer
+            Answer.Body = pOut.ToArray
+            Return Answer
+        End Function
     End Class
 
     Private Shared pHost As SiteHost
@@ -115,6 +119,22 @@ Public Class SiteHost
         Dim wr As New WorkerRequest(page, query, verb, body, headers)
         HttpRuntime.ProcessRequest(wr)
         Return wr.Answer
+    End Function
+
+    ''' <summary>Runs a page class of the tests (no markup) as the handler of a request.</summary>
+    Public Function RunPage(pageType As String, verb As String, query As String, body As Byte(), headers As Dictionary(Of String, String)) As Answer
+        Dim wr As New WorkerRequest("test.aspx", query, verb, body, headers)
+        Dim ctx As New HttpContext(wr)
+        HttpContext.Current = ctx
+        Try
+            CType(Activator.CreateInstance(Type.GetType(pageType, True)), IHttpHandler).ProcessRequest(ctx)
+            ctx.Response.Flush()
+        Catch ex As Threading.ThreadAbortException
+            Threading.Thread.ResetAbort()
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+        Return wr.Finish()
     End Function
 
     ''' <summary>Runs SQL against the site's database; the rows of a query come back as a table.</summary>

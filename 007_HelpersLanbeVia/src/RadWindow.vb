@@ -189,7 +189,7 @@ Public Class RadWindow
                                       editFormUrl As String,
                                       theGUID As String,
                                       windowTitle As String,
-                                      openerGrid As RadGrid,
+                                      openerGrid As Telerik.Web.UI.RadGrid,
                                       width As Integer,
                                       height As Integer,
                                       anchorObj_clientID As String,
@@ -208,7 +208,7 @@ Public Class RadWindow
                                       editFormUrl As String,
                                       urlArgs As String(),
                                       windowTitle As String,
-                                      openerGrid As RadGrid,
+                                      openerGrid As Telerik.Web.UI.RadGrid,
                                       width As Integer,
                                       height As Integer,
                                       anchorObj_clientID As String,
@@ -222,11 +222,11 @@ Public Class RadWindow
   ''' Width and height are always passed on as strings, so 0 arrives client-side as 0. On the
   ''' client that means width becomes the document width minus 60 and height stays unchanged.
   ''' </summary>
-  Private Shared Function OpenWindowImageTag(imageURL As String,
+  Private Shared Overloads Function OpenWindowImageTag(imageURL As String,
                                              toolTip As String,
                                              formatedUrl As String,
                                              windowTitle As String,
-                                             openerGrid As RadGrid,
+                                             openerGrid As Telerik.Web.UI.RadGrid,
                                              width As Integer,
                                              height As Integer,
                                              anchorObj_clientID As String,

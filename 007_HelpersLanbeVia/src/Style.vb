@@ -42,7 +42,7 @@ Public Class Style
             ' semicolon, or start with a space, otherwise two selectors or declarations fuse into
             ' one. Later rules of equal specificity override earlier ones, so the order of blocks
             ' is part of the result.
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             cssStyle.Append(" .RadGrid_HomeCockpit .rgRow td,")
             cssStyle.Append(" .RadGrid_HomeCockpit .rgAltRow td,")
@@ -187,7 +187,7 @@ Public Class Style
         ''' order the two load in.
         ''' </summary>
         Public Shared Sub SetStyle_Autoprov()
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
             ' Only adds line breaks between fragments; CSS reads them as whitespace.
             Dim NSeparated As String = Environment.NewLine
 
@@ -222,7 +222,7 @@ Public Class Style
         ''' </summary>
         Public Shared Sub SetStyle(ByVal radGridSkin As String)
 
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
 
             ' ControlChars.Cr only separates fragments; CSS treats the carriage return as
@@ -358,7 +358,7 @@ Public Class Style
         ''' </summary>
         Public Shared Sub SetStyle_HomeCockpit()
         
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             cssStyle.Append(".RadPanelBar_HomeCockpit")
             cssStyle.Append("{")
@@ -599,7 +599,7 @@ Public Class Style
         ''' below are offsets into that image.
         ''' </summary>
         Public Shared Sub SetStyle_HomeCockpit()
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             ' Clears margin and padding on every descendant. The sizes below are then the only
             ' spacing in the box.
@@ -1029,7 +1029,7 @@ Public Class Style
         End Property
 
         Public Shared Sub SetStyle_HomeCockpit()
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             cssStyle.Append(" .RadTreeView_HomeCockpit,")
             cssStyle.Append(" .RadTreeView_HomeCockpit a.rtIn,")
@@ -1102,7 +1102,7 @@ Public Class Style
         ''' </summary>
         Public Shared Sub SetStyle_HomeCockpit()
 
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             cssStyle.Append(".RadWindow_HomeCockpit .rwTopLeft,")
             cssStyle.Append(".RadWindow_HomeCockpit .rwTopRight,")
@@ -1261,7 +1261,7 @@ Public Class Style
         ''' "../../skins/ajax/" plus "loading.gif".
         ''' </summary>
         Public Shared Sub SetStyle_HomeCockpit()
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             ' Loading panel: the image on .raDiv, a dark fill on .raColor, and a 60% see-through
             ' layer on .raTransp.
@@ -1307,7 +1307,7 @@ Public Class Style
         End Property
 
         Public Shared Sub SetStyle_HomeCockpit()
-            Dim cssStyle As New Text.StringBuilder
+            Dim cssStyle As New System.Text.StringBuilder
 
             ' Tab text colour and a 26px line height set the tab height for every tab in the skin.
             cssStyle.Append(" .RadTabStrip_HomeCockpit .rtsLI,")
