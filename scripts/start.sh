@@ -7,11 +7,11 @@ RUN="$ROOT/.run"; SITE="$RUN/site"; PORT="${PORT:-8080}"; FCGI_PORT="${FCGI_PORT
 mkdir -p "$RUN/nginx"
 "$ROOT/scripts/site.sh" "$SITE"
 "$ROOT/scripts/db.sh" "$SITE/config.ini"
-[ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
+pkill -f "fastcgi-mono-server4.exe /applications=/:$SITE " || true
 [ -f "$RUN/nginx/nginx.pid" ] && kill "$(cat "$RUN/nginx/nginx.pid")" 2>/dev/null || true
 sleep 1
 export MONO_IOMAP=all
-(cd "$SITE" && nohup fastcgi-mono-server4 /applications=/:"$SITE" /socket=tcp:127.0.0.1:$FCGI_PORT >"$RUN/fastcgi.log" 2>&1 & echo $! >"$RUN/fastcgi.pid")
+(cd "$SITE" && exec nohup fastcgi-mono-server4 /applications=/:"$SITE" /socket=tcp:127.0.0.1:$FCGI_PORT >"$RUN/fastcgi.log" 2>&1) &
 cat >"$RUN/nginx/nginx.conf" <<CONF
 daemon on;
 pid $RUN/nginx/nginx.pid;

@@ -2,6 +2,8 @@ Imports System.IO
 Imports System.Web
 Imports System.Web.Hosting
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs the laid-out test site (.run/testsite) in its own application domain, as a web server does,
 ''' and answers requests made by the tests.

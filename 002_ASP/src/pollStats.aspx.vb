@@ -252,7 +252,7 @@ Partial Class editor_phone_params_pollStats
     End Sub
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
-        If vars IsNot Nothing Then Session.Item("Variables") = vars
+        If vars IsNot Nothing Then Session.Item("SessionVariables") = vars
     End Sub
 
 #Region "rad_period"

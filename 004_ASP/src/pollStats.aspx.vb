@@ -93,7 +93,7 @@ Partial Public Class editor_system_pollStats
     Protected Sub Page_Unload(sender As Object, e As System.EventArgs) Handles Me.Unload
         'SAVE SESSION VARIABLES
         If Not vars Is Nothing Then
-            Session("Variables") = vars
+            Session("SessionVariables") = vars
         End If
     End Sub
 

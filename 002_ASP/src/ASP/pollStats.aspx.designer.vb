@@ -317,7 +317,6 @@ Namespace ASP
             MyBase.FrameworkInitialize()
             Me.__BuildControlTree(Me)
             Me.AddWrappedFileDependencies(editor_phone_params_pollstats_aspx.__fileDependencies)
-            Me.ValidateRequestMode = Global.System.Web.UI.ValidateRequestMode.Disabled
         End Sub
 
         <DebuggerNonUserCode()>

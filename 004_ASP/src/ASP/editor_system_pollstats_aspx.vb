@@ -290,7 +290,6 @@ Namespace ASP
             ' ASP.NET rebuilds the page when the page, the master page or either code file listed
             ' in the constructor changes.
             Me.AddWrappedFileDependencies(__fileDependencies)
-            Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
         End Sub
 
         <DebuggerNonUserCode>

@@ -567,7 +567,6 @@ Public Class editor_system_importexport_aspx
         MyBase.FrameworkInitialize()
         BuildControlTree(Me)
         AddWrappedFileDependencies(fileDependencies)
-        Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
     End Sub
 
     Public Overrides Function GetTypeHashCode() As Integer

@@ -155,7 +155,6 @@ Namespace ASP
             BuildControlTree(Me)
             AddWrappedFileDependencies(fileDependencies)
             ' Request validation is disabled for this page.
-            Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
         End Sub
 
         <System.Diagnostics.DebuggerNonUserCode()>
