@@ -144,6 +144,12 @@ Public Class SiteHost
         Return HelpersObnorelPublic.SQL2.GetDataTable(query, values)
     End Function
 
+    ''' <summary>Imports an export's bytes as the program's import does (Queries2.ImportExport.ImportData).</summary>
+    Public Function ImportData(data As Byte()) As Boolean
+        Dim main, cleared, inserted, errors As Integer, restart, reload As Boolean
+        Return Queries2.ImportExport.ImportData(data, False, main, cleared, inserted, errors, restart, reload) AndAlso errors = 0
+    End Function
+
     ''' <summary>Sets AppCheckDB, so that the next .aspx request checks the database.</summary>
     Public Sub SetCheckDb()
         Dim c As AutoprovLibs.v2.Structures.Config = AutoprovLibs.v2.Config.GetConfig(True)

@@ -120,8 +120,8 @@ Partial Class editor_phone_params_schemes
             If vars Is Nothing OrElse vars.agent.GUID = "" Then Response.Redirect("../../editor/builder/error.aspx")
 
             With vars.agent
-                _rightShow = PageRights.HasRight(vars.agent, Enums.rights.schemes_show)
-                _rightEdit = PageRights.HasRight(vars.agent, Enums.rights.schemes_edit)
+                _rightShow = PageRights.HasRight(vars.agent, Enums.Rights.SchemesShow)
+                _rightEdit = PageRights.HasRight(vars.agent, Enums.Rights.SchemesEdit)
                 PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
                 _license = CType(Application("AppVarName_License"), XLicense.Lic)
                 _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsMelvaRexSuperAdmin(_license.customerGUID, .AgentType)
@@ -143,7 +143,7 @@ Partial Class editor_phone_params_schemes
 
     Protected Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload
         If vars IsNot Nothing Then
-            Session("Variables") = vars
+            Session("SessionVariables") = vars
         End If
     End Sub
 #End Region
@@ -222,7 +222,7 @@ Partial Class editor_phone_params_schemes
         sbJS.AppendFormat("   if (eventArgs.get_eventTarget().indexOf('{0}') >= 0)", _commExport)
         sbJS.Append("             eventArgs.set_enableAjax(false);")
         sbJS.Append("}")
-        Scripts.RegisterClientScriptBlock(sbJS.ToString(), "")
+        HelpersObnorelPublic.Scripts.RegisterClientScriptBlock(sbJS.ToString(), "")
     End Sub
 
     Private Sub loadLabels()
@@ -296,7 +296,7 @@ Partial Class editor_phone_params_schemes
         setBrandButton()
         hid_AlphaIndex.Value = Request.QueryString("alphaIndex")
 
-        If vars.agent.AgentType < Enums.AgentType.operatorCountry Then
+        If vars.agent.AgentType < HelpersObnorelPublic.Enums.AgentType.operatorCountry Then
             dt = Queries2.Agents.GetAgents_NamesList()
             If dt.Rows.Count = 0 Then
                 td_agents.Visible = False
@@ -331,7 +331,7 @@ Partial Class editor_phone_params_schemes
     End Sub
 
     Private Sub setBrandButton()
-        td_brands.Visible = (_license.enableBranding And vars.agent.AgentType = Enums.AgentType.operatorSuperAdmin)
+        td_brands.Visible = (_license.enableBranding And vars.agent.AgentType = HelpersObnorelPublic.Enums.AgentType.operatorSuperAdmin)
         If _license.enableBranding Then
             If vars.Brands Then
                 btn_Brands.ImageUrl = URLs.Images.Icons.x16.brandX
@@ -378,7 +378,7 @@ Partial Class editor_phone_params_schemes
             End If
 
             If Queries2.Schemes.duplicateScheme(pSGuid, pGuid_NEW, pDuplicateGroups, pDupliacteAccount) Then
-                If vars.agent.AgentType = Enums.AgentType.operatorCountry Then
+                If vars.agent.AgentType = HelpersObnorelPublic.Enums.AgentType.operatorCountry Then
                     vars.agent.Schemes.Add(pGuid_NEW)
                     Queries2.Agents.UpdateSchemes(vars.agent.GUID, HelpersObnorelPublic.Common.ArrayToString(vars.agent.Schemes, ";"))
                 End If
@@ -406,13 +406,13 @@ Partial Class editor_phone_params_schemes
         HelpersLanbeVia.RadGrid.ImgURLCancel = "ico16_cancel.png"
         'RADGRIDs
         Dim rTV, rTV_detail As GridTableView
-        Dim rVis_showParams As Boolean = PageRights.HasRight(vars.agent, Enums.rights.relSchemeParam_show)
-        Dim rVis_showParamsEditor As Boolean = PageRights.HasRight(vars.agent, Enums.rights.newParams)
-        Dim rVis_showAccounts As Boolean = PageRights.HasRight(vars.agent, Enums.rights.accounts_show)
-        Dim rVis_showLogs As Boolean = PageRights.HasRight(vars.agent, Enums.rights.logs_show)
-        Dim rVis_showSetup As Boolean = PageRights.HasRight(vars.agent, Enums.rights.brandSetup_show)
-        Dim rVis_showBrandFiles As Boolean = PageRights.HasRight(vars.agent, Enums.rights.brandFiles_show)
-        Dim rVis_showContacts As Boolean = _enableContacts And PageRights.HasRight(vars.agent, Enums.rights.contacts_show)
+        Dim rVis_showParams As Boolean = PageRights.HasRight(vars.agent, Enums.Rights.ParamsShow)
+        Dim rVis_showParamsEditor As Boolean = PageRights.HasRight(vars.agent, Enums.Rights.ParamsEditorShow)
+        Dim rVis_showAccounts As Boolean = PageRights.HasRight(vars.agent, Enums.Rights.AccountsShow)
+        Dim rVis_showLogs As Boolean = PageRights.HasRight(vars.agent, Enums.Rights.LogsShow)
+        Dim rVis_showSetup As Boolean = PageRights.HasRight(vars.agent, Enums.Rights.SoftwareShow)
+        Dim rVis_showBrandFiles As Boolean = PageRights.HasRight(vars.agent, Enums.Rights.SoftwareShow)
+        Dim rVis_showContacts As Boolean = _enableContacts And PageRights.HasRight(vars.agent, Enums.Rights.ContactsShow)
 
         Dim rVis_activateTimer As Boolean = _license.activatePollTimer
         Dim rVis_allowDisablePoll As Boolean = _license.allowDisablePolling
@@ -495,7 +495,7 @@ Partial Class editor_phone_params_schemes
 
     Protected Sub rGrid_NeedDataSource(ByVal source As Object, ByVal e As GridNeedDataSourceEventArgs) Handles rGrid.NeedDataSource
         Dim pAgentGUID As String = ""
-        Dim pListIsForSuperAdmin As Boolean = vars.agent.AgentType <= Enums.AgentType.operatorSuperAdmin
+        Dim pListIsForSuperAdmin As Boolean = vars.agent.AgentType <= HelpersObnorelPublic.Enums.AgentType.operatorSuperAdmin
 
         If pListIsForSuperAdmin Then pAgentGUID = hid_AgentGUID.Value
 
@@ -775,7 +775,7 @@ Partial Class editor_phone_params_schemes
 
         setupTemplate = CStr(htValues(_i_setupTemplate))
         pDescription = CStr(htValues(_i_Description))
-        pAlphaNumeric = ""
+        pAlphaNumeric = schemeGUID
 
         pActive_int = CInt(IIf(CBool(htValues(_i_Active)), 1, 0))
         pPriorPoll = CInt(IIf(CBool(htValues(_i_PriorPoll)), 1, 0))
@@ -848,7 +848,7 @@ Partial Class editor_phone_params_schemes
                                     pFetchUrlSequence, _
                                     0, _
                                     False) Then
-                If vars.agent.AgentType = Enums.AgentType.operatorCountry Then
+                If vars.agent.AgentType = HelpersObnorelPublic.Enums.AgentType.operatorCountry Then
                     vars.agent.Schemes.Add(schemeGUID)
                     Queries2.Agents.UpdateSchemes(vars.agent.GUID, HelpersObnorelPublic.Common.ArrayToString(vars.agent.Schemes, ";"))
                 End If

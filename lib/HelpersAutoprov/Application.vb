@@ -4,7 +4,7 @@ Imports HelpersObnorelPublic
 Namespace HelpersAutoprov
 
     ''' <summary>The application variables that every request relies on.</summary>
-    Public Class Application
+    Partial Public Class Application
 
         ''' <summary>Sets the named application variable where it is empty, or always with force.</summary>
         Public Shared Sub SetApplicationGlobalVariable(ByVal name As String, ByVal force As Boolean)
@@ -46,7 +46,7 @@ Namespace HelpersAutoprov
 
     End Class
 
-    Public Class Services
+    Partial Public Class Services
 
         ''' <summary>The services that the autoprovisioning application answers at its service URL.</summary>
         Public Enum Service

@@ -10,6 +10,22 @@ Namespace HelpersObnorelPublic
             Return value.ToString(If(withTime, "dd.MM.yyyy HH:mm:ss", "dd.MM.yyyy"))
         End Function
 
+        ''' <summary>The items joined by the separator.</summary>
+        Public Shared Function ArrayToString(ByVal items As IEnumerable, ByVal separator As String) As String
+            Return String.Join(separator, items.Cast(Of Object))
+        End Function
+
+        ''' <summary>Whether the text contains the search text, ignoring case.</summary>
+        Public Shared Function StringsContains(ByVal text As String, ByVal search As String) As Boolean
+            Return If(text, "").IndexOf(If(search, ""), StringComparison.OrdinalIgnoreCase) >= 0
+        End Function
+
+        ''' <summary>A new GUID as hex digits, at most length of them.</summary>
+        Public Shared Function NewGUID(ByVal length As Integer) As String
+            Dim g As String = Guid.NewGuid.ToString("N")
+            Return g.Substring(0, Math.Min(length, g.Length))
+        End Function
+
     End Class
 
     ''' <summary>The rights of the signed-in agent on the pages.</summary>

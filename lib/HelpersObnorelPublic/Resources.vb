@@ -6,7 +6,7 @@ Namespace HelpersObnorelPublic
     ''' The texts of the pages, from the resource file Strings.resx: the key of a text is the page's
     ''' name, the prefix and the text's number or the control's ID, joined by "_".
     ''' </summary>
-    Public Class Resources
+    Partial Public Class Resources
 
         Private Shared ReadOnly pManager As New System.Resources.ResourceManager("HelpersObnorelPublic.Strings", GetType(Resources).Assembly)
 

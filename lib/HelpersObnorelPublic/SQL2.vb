@@ -77,6 +77,16 @@ Namespace HelpersObnorelPublic
             End Using
         End Function
 
+        ''' <summary>Inserts the rows of the table into the database table of that name.</summary>
+        Friend Shared Sub InsertRows(ByVal table As String, ByVal rows As DataTable)
+            Dim cols As List(Of DataColumn) = rows.Columns.Cast(Of DataColumn).ToList
+            Dim sql As String = String.Format("INSERT INTO `{0}` ({1}) VALUES ({2})", table, String.Join(", ", cols.Select(Function(c) "`" & c.ColumnName & "`")),
+                                              String.Join(", ", cols.Select(Function(c, i) "@p" & i)))
+            For Each r As DataRow In rows.Rows
+                ExecuteNonQuery(sql, cols.Select(Function(c) r(c)).ToArray)
+            Next
+        End Sub
+
         Public Shared Function ExecuteNonQuery(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
             Using cn As MySqlConnection = OpenConnection(), cmd As MySqlCommand = NewCommand(cn, sql, values)
                 Return cmd.ExecuteNonQuery()

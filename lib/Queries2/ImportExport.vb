@@ -2,7 +2,7 @@ Imports HelpersObnorelPublic
 
 Namespace Queries2
 
-    Public Class ImportExport
+    Partial Public Class ImportExport
 
         ''' <summary>The key of the export files (HelpersObnorelPublic.Data.SerializeDataset).</summary>
         Friend Const ExportKey As String = "YOUR_EXPORT_ENCRYPTION_KEY"

@@ -2,7 +2,7 @@ Imports HelpersObnorelPublic
 
 Namespace Queries2
 
-    Public Class Schemes
+    Partial Public Class Schemes
 
         ''' <summary>The scheme's licence limit (maxLicences), 0 where it has none.</summary>
         Public Shared Function GetMaxLicenses(ByVal schemeGUID As String) As Integer

@@ -96,8 +96,10 @@ Namespace Telerik.Web.UI
     ''' Stand-in: writes the plainest client shim of the window manager's functions that the pages'
     ''' scripts call, where a window opens its URL in a browser window.
     ''' </summary>
+    <ParseChildren(True)>
     Public Class RadWindowManager
         Inherits WebControl
+        <PersistenceMode(PersistenceMode.InnerProperty)>
         Public ReadOnly Property Windows As New RadWindowCollection
         Public Property Skin As String = ""
         Public Property VisibleStatusbar As Boolean

@@ -108,7 +108,7 @@ Namespace Telerik.Web.UI
 
     Public Class RadGrid
         Inherits WebControl
-        Implements INamingContainer
+        Implements INamingContainer, IPostBackEventHandler
 
         Public Event NeedDataSource(ByVal sender As Object, ByVal e As GridNeedDataSourceEventArgs)
         Public Event ColumnCreated(ByVal sender As Object, ByVal e As GridColumnCreatedEventArgs)
@@ -273,6 +273,20 @@ Namespace Telerik.Web.UI
                     Exit Sub
             End Select
             Rebind()
+        End Sub
+
+        ''' <summary>
+        ''' A command fired at the grid from the client ("FireCommand:TABLEVIEW;COMMAND;ARGUMENT"), for
+        ''' the data row whose index the argument is, else for the table's command row.
+        ''' </summary>
+        Public Sub RaisePostBackEvent(ByVal eventArgument As String) Implements IPostBackEventHandler.RaisePostBackEvent
+            If Not eventArgument.StartsWith("FireCommand:") Then Exit Sub
+            Dim parts() As String = eventArgument.Substring(12).Split(";"c)
+            Dim index As Integer
+            Dim item As GridItem = Nothing
+            If parts.Length > 2 AndAlso Integer.TryParse(parts(2), index) Then item = MasterTableView.Items.Find(Function(i) i.ItemIndex = index)
+            If item Is Nothing Then item = New GridCommandItem(MasterTableView)
+            HandleCommand(item, Me, New CommandEventArgs(parts(1), If(parts.Length > 2, parts(2), "")))
         End Sub
 
         ''' <summary>The rows of a table as CSV: the header texts, then the texts of the data cells.</summary>
