@@ -40,6 +40,27 @@ Public Class Browser
         Return Send("POST", url, Text.Encoding.UTF8.GetBytes(body), "application/x-www-form-urlencoded")
     End Function
 
+    ''' <summary>Posts the last page's form as multipart/form-data with a file in the file field.</summary>
+    Public Function PostFile(url As String, fields As Dictionary(Of String, String), fileField As String, fileName As String, content As Byte()) As SiteHost.Answer
+        Dim boundary As String = "----b" & Guid.NewGuid.ToString("N")
+        Dim all As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(Last.Text, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
+            all(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each f In fields
+            all(f.Key) = f.Value
+        Next
+        Dim ms As New IO.MemoryStream
+        Dim write As Action(Of String) = Sub(t) ms.Write(Text.Encoding.UTF8.GetBytes(t), 0, Text.Encoding.UTF8.GetByteCount(t))
+        For Each f In all
+            write(String.Format("--{0}{1}Content-Disposition: form-data; name=""{2}""{1}{1}{3}{1}", boundary, vbCrLf, f.Key, f.Value))
+        Next
+        write(String.Format("--{0}{1}Content-Disposition: form-data; name=""{2}""; filename=""{3}""{1}Content-Type: application/octet-stream{1}{1}", boundary, vbCrLf, fileField, fileName))
+        ms.Write(content, 0, content.Length)
+        write(String.Format("{1}--{0}--{1}", boundary, vbCrLf))
+        Return Send("POST", url, ms.ToArray, "multipart/form-data; boundary=" & boundary)
+    End Function
+
     ''' <summary>Signs in on the login page.</summary>
     Public Function SignIn(user As String, password As String) As SiteHost.Answer
         [Get]("editor/builder/login.aspx")

@@ -99,7 +99,7 @@ Public Class SchemesTests
         Assert.Contains("export_scheme__", download.Headers("Content-Disposition"))
         pHost.Sql("DELETE FROM schemes WHERE GUID = 'sa'")
         pHost.Sql("DELETE FROM params")
-        Assert.True(pHost.ImportData(download.Body))
+        Assert.Equal("True 2 0 2 0 False True", pHost.ImportData(download.Body, False))
         Assert.Equal("Alpha", Value("SELECT Description FROM schemes WHERE GUID = 'sa'"))
         Assert.Equal("alpha", Value("SELECT ParamValue FROM params WHERE SchemeGUID = 'sa'"))
     End Sub

@@ -145,9 +145,11 @@ Public Class SiteHost
     End Function
 
     ''' <summary>Imports an export's bytes as the program's import does (Queries2.ImportExport.ImportData).</summary>
-    Public Function ImportData(data As Byte()) As Boolean
+    ''' <returns>Its result and counts: "result tables cleared inserted errors restart reload".</returns>
+    Public Function ImportData(data As Byte(), clearBeforeImport As Boolean) As String
         Dim main, cleared, inserted, errors As Integer, restart, reload As Boolean
-        Return Queries2.ImportExport.ImportData(data, False, main, cleared, inserted, errors, restart, reload) AndAlso errors = 0
+        Dim result As Boolean = Queries2.ImportExport.ImportData(data, clearBeforeImport, main, cleared, inserted, errors, restart, reload)
+        Return String.Join(" ", result, main, cleared, inserted, errors, restart, reload)
     End Function
 
     ''' <summary>Sets AppCheckDB, so that the next .aspx request checks the database.</summary>

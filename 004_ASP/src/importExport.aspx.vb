@@ -119,7 +119,7 @@ Public Class editor_system_importExport
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
         If Not vars Is Nothing Then
-            Session("Variables") = vars
+            Session("SessionVariables") = vars
         End If
     End Sub
 #End Region
@@ -262,7 +262,7 @@ Public Class editor_system_importExport
         Me.btn_ImportFromPrimary.ImageUrl = Consts.URLs.Images.Icons.x48.serverToDb
 
         '' Sales and Operators do not have rights on messages, lang and params!
-        If vars.agent.AgentType >= HelpersObnorelPublic.Consts.agentType.Sales Then
+        If vars.agent.AgentType >= HelpersObnorelPublic.Enums.AgentType.Sales Then
             Me.cBox_Messages.Visible = False
             Me.cBox_ParamsError.Visible = False
         End If
@@ -434,7 +434,7 @@ Public Class editor_system_importExport
     ''' When Queries2.ImportExport.ImportData returns False, report is left as the caller passed it,
     ''' and cntErrors holds whatever that call set.
     ''' </summary>
-    Private Sub ImportData(ByVal data() As Byte, ByVal clearBeforeImport As Boolean, ByVal autobackup As Boolean, ByRef cntErrors As String, ByRef report As String)
+    Private Sub ImportData(ByVal data() As Byte, ByVal clearBeforeImport As Boolean, ByVal autobackup As Boolean, ByRef cntErrors As Integer, ByRef report As String)
         If data Is Nothing OrElse data.Length = 0 Then
             report = "Imported data buffer seems to be empty!"
             cntErrors = 1
@@ -547,7 +547,7 @@ Public Class editor_system_importExport
         '' example: http://docs.telerik.com/devtools/aspnet-ajax/controls/progressarea/examples/uploadprogressindication/defaultcs.aspx
         '' http://www.telerik.com/help/aspnet-ajax/progress-sample-usages.html
 
-        Dim _language As String = IIf(Me.vars.Language = XLanguage.NINJA_LANGUAGE.DE_DE, "de-DE", "en-US")
+        Dim _language As String = IIf(Me.vars.Language = HelpersObnorelPublic.Enums.Language.German, "de-DE", "en-US")
 
         With Me.rPogressArea
             .Skin = "Default"

@@ -10,6 +10,17 @@ Namespace HelpersObnorelPublic
             Return value.ToString(If(withTime, "dd.MM.yyyy HH:mm:ss", "dd.MM.yyyy"))
         End Function
 
+        ''' <summary>A size in bytes as B, KB or MB; with the unit's name where asked.</summary>
+        Public Shared Function GetFileSize(ByVal bytes As Long, ByVal withUnit As Boolean) As String
+            Dim units() As String = {"B", "KB", "MB", "GB"}
+            Dim size As Double = bytes, u As Integer = 0
+            Do While size >= 1024 AndAlso u < units.Length - 1
+                size /= 1024
+                u += 1
+            Loop
+            Return size.ToString(If(u = 0, "0", "0.0"), Globalization.CultureInfo.InvariantCulture) & If(withUnit, " " & units(u), "")
+        End Function
+
         ''' <summary>The items joined by the separator.</summary>
         Public Shared Function ArrayToString(ByVal items As IEnumerable, ByVal separator As String) As String
             Return String.Join(separator, items.Cast(Of Object))

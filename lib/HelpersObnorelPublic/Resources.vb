@@ -16,7 +16,7 @@ Namespace HelpersObnorelPublic
             Return pManager
         End Function
 
-        Private Shared Function Lookup(ByVal rm As System.Resources.ResourceManager, ByVal key As String, ByVal htmlEncode As Boolean) As String
+        Friend Shared Function Lookup(ByVal rm As System.Resources.ResourceManager, ByVal key As String, ByVal htmlEncode As Boolean) As String
             Dim text As String = If(rm.GetString(key), "")
             Return If(htmlEncode, HttpUtility.HtmlEncode(text), text)
         End Function

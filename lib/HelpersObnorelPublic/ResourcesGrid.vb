@@ -2,6 +2,17 @@ Namespace HelpersObnorelPublic
 
     Partial Public Class Resources
 
+        ''' <summary>The texts that all pages share.</summary>
+        Public Enum GeneralStrings
+            btnOk
+            btnCancel
+        End Enum
+
+        ''' <summary>A shared text ("general_btnOk", ...), the suffix appended.</summary>
+        Public Shared Function GetGeneralString(ByVal rm As System.Resources.ResourceManager, ByVal text As GeneralStrings, ByVal suffix As String, ByVal htmlEncode As Boolean) As String
+            Return Lookup(rm, "general_" & text.ToString, htmlEncode) & suffix
+        End Function
+
         ''' <summary>
         ''' The texts of the grids' commands ("grid_addNew", ...), where "{0}" stands for the thing the
         ''' grid lists.

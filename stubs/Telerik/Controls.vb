@@ -117,22 +117,6 @@ Namespace Telerik.Web.UI
         End Sub
     End Class
 
-    Public Enum ProgressIndicators
-        None = 0
-        TotalProgressBar = 1
-        TotalProgress = 2
-        TotalProgressPercent = 4
-        RequestSize = 8
-        FilesCountBar = 16
-        FilesCount = 32
-        FilesCountPercent = 64
-        SelectedFilesCount = 128
-        CurrentFileName = 256
-        TimeElapsed = 512
-        TimeEstimated = 1024
-        TransferSpeed = 2048
-    End Enum
-
     ''' <summary>Stand-in: renders nothing.</summary>
     Public Class RadProgressManager
         Inherits WebControl
@@ -143,8 +127,10 @@ Namespace Telerik.Web.UI
     ''' <summary>Stand-in: renders nothing.</summary>
     Public Class RadProgressArea
         Inherits WebControl
-        Public Property ProgressIndicators As ProgressIndicators
+        Public Property ProgressIndicators As Upload.ProgressIndicators
         Public Property Skin As String = ""
+        Public Property Culture As Globalization.CultureInfo
+        Public Property DisplayCancelButton As Boolean
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
         End Sub
     End Class
@@ -563,5 +549,18 @@ Namespace Telerik.Web.UI
     End Class
 
 #End Region
+
+End Namespace
+
+Namespace Telerik.Web.UI.Upload
+
+    Public Enum ProgressIndicators
+        None = 0
+        TotalProgressBar = 1
+        TotalProgressPercent = 4
+        TimeElapsed = 512
+        TimeEstimated = 1024
+        TransferSpeed = 2048
+    End Enum
 
 End Namespace

@@ -9,29 +9,6 @@ Public Class editor_system_importexport_aspx
     Private Shared initialized As Boolean
     Private Shared fileDependencies As Object
 
-    Protected WithEvents lbl_Export As Label
-    Protected WithEvents cBox_Agents As CheckBox
-    Protected WithEvents cBox_Schemes As CheckBox
-    Protected WithEvents cBox_ParamsError As CheckBox
-    Protected WithEvents cBox_Messages As CheckBox
-    Protected WithEvents btn_Export As ImageButton
-    Protected WithEvents div_import As HtmlGenericControl
-    Protected WithEvents lbl_Import As Label
-    Protected WithEvents upl_Import As HtmlInputFile
-    Protected WithEvents btn_Import As ImageButton
-    Protected WithEvents div_primary As HtmlGenericControl
-    Protected WithEvents info_AutobackupPrimary As Label
-    Protected WithEvents btn_ImportFromPrimary As ImageButton
-    Protected WithEvents btn_ExportToPrimary As ImageButton
-    Protected WithEvents lbl_ImportFromPrimary As Label
-    Protected WithEvents lbl_ExportToPrimary As Label
-    Protected WithEvents div_fallback As HtmlGenericControl
-    Protected WithEvents info_AutobackupFallback As Label
-    Protected WithEvents btn_ImportFromFallback As ImageButton
-    Protected WithEvents btn_ExportToFallback As ImageButton
-    Protected WithEvents lbl_ImportFromFallback As Label
-    Protected WithEvents lbl_ExportToFallback As Label
-    Protected WithEvents div_progressArea As HtmlGenericControl
 
     Public Sub New()
         ' The script timeout is in seconds, so 30000000 is about 347 days (30000000 / 86400). Long

@@ -21,6 +21,8 @@ Public Class editor_builder_login
         vars.agent = New Structures.Agent(CStr(r("GUID")), CType(r("AgentType"), HelpersObnorelPublic.Enums.AgentType), txt_Username.Text, "", CStr(r("Firstname")), CStr(r("Lastname")), "", Now)
         vars.agent.Schemes.AddRange(CStr(r("Schemes")).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries))
         Session("SessionVariables") = vars
+        Dim lic As HelpersAutoprov.XLicense.Lic = CType(Application("AppVarName_License"), HelpersAutoprov.XLicense.Lic)
+        Session("Session_PrimaryServer") = If(lic.PrimaryServers.Find(Function(p) p.Enabled), New HelpersAutoprov.XLicense.LicPrimaryServer)
         Response.Redirect(If(Request.QueryString("ReturnUrl"), "../phone_params/schemes.aspx"))
     End Sub
 
