@@ -1,7 +1,7 @@
 #!/bin/bash
 # Starts MariaDB (Debian's mariadb-server) on 127.0.0.1 with the project's own data folder if it
 # isn't running, then creates the database and user that the given config.ini names and its tables
-# from web/App_Data/schema.sql.  Usage: scripts/db.sh [config.ini]
+# from the schema files in web/App_Data.  Usage: scripts/db.sh [config.ini]
 set -e
 ROOT="$(cd "$(dirname "$0")/.." && pwd)"
 INI="${1:-$ROOT/web/config.ini}"
@@ -24,4 +24,4 @@ CREATE USER IF NOT EXISTS '$USER_'@'localhost' IDENTIFIED BY '$PASS';
 GRANT ALL ON \`$DB\`.* TO '$USER_'@'127.0.0.1';
 GRANT ALL ON \`$DB\`.* TO '$USER_'@'localhost';
 SQL
-mysql --socket="$SOCK" -uroot "$DB" < "$ROOT/web/App_Data/schema.sql"
+for f in "$ROOT"/web/App_Data/schema*.sql; do mysql --socket="$SOCK" -uroot "$DB" < "$f"; done

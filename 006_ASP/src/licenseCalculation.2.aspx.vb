@@ -50,7 +50,7 @@ Partial Class editor_licensing_licenseCalculation
         ' check page rights
         HelpersObnorelPublic.PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
         'global superadmin
-        _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsGlobalIpTelSuperAdmin(_license.customerGUID, .AgentType)
+        _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsMelvaRexSuperAdmin(_license.customerGUID, .AgentType)
       End With
       ' load js/css
       LoadJS()

@@ -1,10 +1,11 @@
 Imports System.Web.UI.WebControls
 Imports Telerik.Web.UI
-Imports HelpersTerziusPublic
-Imports HelpersTerziusPublic.Common
+Imports HelpersObnorelPublic
+Imports HelpersObnorelPublic.Common
 Imports HelpersLanbeVia
+Imports HelpersLanbeVia.RadGrid
 
-Class editor_licensing_licenseKeys
+Public Class editor_licensing_licenseKeys
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
@@ -132,7 +133,7 @@ Class editor_licensing_licenseKeys
                 _rightEdit = CBool(_license.Licensing.Enabled And PageRights.HasRight(vars.agent, 122))
                 PageRights.HasPageRights(vars.agent, _rightShow, _rightEdit, "You are not allowed to see this page!")
             End With
-            _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsGlobalIpTelSuperAdmin(_license.customerGUID, vars.agent.AgentType)
+            _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsMelvaRexSuperAdmin(_license.customerGUID, vars.agent.AgentType)
 
             LoadLabels()
             '--
@@ -161,7 +162,7 @@ Class editor_licensing_licenseKeys
     End Sub
 
     Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
-        If vars IsNot Nothing Then Session("Variables") = vars
+        If vars IsNot Nothing Then Session("SessionVariables") = vars
     End Sub
 
     Private Sub LoadAjax()
@@ -175,42 +176,42 @@ Class editor_licensing_licenseKeys
     End Sub
 
     Private Sub LoadLabels()
-        Dim _rm As System.Resources.ResourceManager = HelpersTerziusPublic.Resources.GetResourceManager(vars.Language)
+        Dim _rm As System.Resources.ResourceManager = HelpersObnorelPublic.Resources.GetResourceManager(vars.Language)
         Const folder As String = "editor_builder_licensing_licenseKeys"
         Dim controlIndex As String = ""
-        Dim rmString = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 1, False)
-        HelpersTerziusPublic.Resources.SetGridStrings(_rm, rmString, _t_addNew, _t_edit, _t_duplicate, _a_duplicate, _t_delete, _a_delete, _t_restore, _t_remove, _a_remove, _t_setActivated, _t_setDesactivated, _a_dataSaved, _t_noRecords)
-        _t_pageTitle = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 2, True)
-        _t_showErrorLogs = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 5, False)
-        _t_istestKeyFalse = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 6, False)
-        _t_istestKeyTrue = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 7, False)
+        Dim rmString = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 1, False)
+        HelpersObnorelPublic.Resources.SetGridStrings(_rm, rmString, _t_addNew, _t_edit, _t_duplicate, _a_duplicate, _t_delete, _a_delete, _t_restore, _t_remove, _a_remove, _t_setActivated, _t_setDesactivated, _a_dataSaved, _t_noRecords)
+        _t_pageTitle = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 2, True)
+        _t_showErrorLogs = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 5, False)
+        _t_istestKeyFalse = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 6, False)
+        _t_istestKeyTrue = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 7, False)
 
-        _h_isActive = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 11, True)
-        _h_SchemeGUID = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 12, True)
-        _h_customerNumber = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 13, True)
-        _h_invoiceNumber = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 14, True)
-        _h_licenseCounter = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 15, True)
-        _h_licenseDate = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 16, True)
-        _h_licenseKey = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 17, True)
-        _h_validUntil = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 18, True)
-        _h_createdDate = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 19, True)
-        _h_phoneId = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 20, True)
-        _h_phoneIdMD5 = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 21, True)
-        _h_phoneStatus = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 22, True)
-        _h_reason = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 25, True)
-        _h_softwareVersion = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 26, True)
-        _h_localIP = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 27, True)
-        _h_winUser = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 28, True)
-        _t_unregister = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 31, False)
-        _a_unregister = HelpersTerziusPublic.Resources.GetString(_rm, folder, controlIndex, 32, False)
+        _h_isActive = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 11, True)
+        _h_SchemeGUID = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 12, True)
+        _h_customerNumber = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 13, True)
+        _h_invoiceNumber = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 14, True)
+        _h_licenseCounter = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 15, True)
+        _h_licenseDate = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 16, True)
+        _h_licenseKey = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 17, True)
+        _h_validUntil = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 18, True)
+        _h_createdDate = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 19, True)
+        _h_phoneId = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 20, True)
+        _h_phoneIdMD5 = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 21, True)
+        _h_phoneStatus = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 22, True)
+        _h_reason = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 25, True)
+        _h_softwareVersion = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 26, True)
+        _h_localIP = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 27, True)
+        _h_winUser = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 28, True)
+        _t_unregister = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 31, False)
+        _a_unregister = HelpersObnorelPublic.Resources.GetString(_rm, folder, controlIndex, 32, False)
 
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, btn_FilterSet)
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, btn_FilterClear)
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterSchemes)
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterCustomerNumber)
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterInvoiceNumber)
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterLicenseKey)
-        HelpersTerziusPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterPhoneID)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, btn_FilterSet)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, btn_FilterClear)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterSchemes)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterCustomerNumber)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterInvoiceNumber)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterLicenseKey)
+        HelpersObnorelPublic.Resources.GetControlString(_rm, folder, controlIndex, True, lbl_FilterPhoneID)
     End Sub
 
     Private Sub LoadObjects()
@@ -226,7 +227,7 @@ Class editor_licensing_licenseKeys
         btn_FilterSet.OnClientClick = String.Format("return ($('#{0}').val()>'' || $('#{1}').val()>'' || $('#{2}').val()>'' || $('#{3}').val()>'' || $('#{4}').val()>'' || $('#{5} input[type=radio]:checked').val()!=null)", ctrlIds)
 
         'FilterSchemes
-        Dim dt As DataTable = Queries2.Schemes.getSchemesList(vars.agent.AgentType = HelpersTerziusPublic.Enums.AgentType.SuperAdmin Or vars.agent.AgentType = HelpersTerziusPublic.Enums.AgentType.Queries, vars.agent.Schemes)
+        Dim dt As DataTable = Queries2.Schemes.getSchemesList(vars.agent.AgentType = HelpersObnorelPublic.Enums.AgentType.SuperAdmin Or vars.agent.AgentType = HelpersObnorelPublic.Enums.AgentType.Queries, vars.agent.Schemes)
         '-- frontier
         For Each dr As DataRow In dt.Select("IsBrand=0")
             dd_FilterSchemes.Items.Add(New ListItem(CStr(dr.Item("Description")), CStr(dr.Item(_i_GUID))))
@@ -380,7 +381,7 @@ Class editor_licensing_licenseKeys
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_GUID, False))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_isTestKey, False))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_isActive, False))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_setIsActive, _rightEdit, _h_isActive, , GridButtonColumnType.ImageButton, _t_setActivated))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_setIsActive, _rightEdit, _h_isActive, 0, GridButtonColumnType.ImageButton, _t_setActivated, "", ""))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_edit, _IsWwwMyProvisioningSuperAdmin, , 16))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_showErrorLogs, True, , 16))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_licenseKey, , _h_licenseKey))
@@ -390,7 +391,7 @@ Class editor_licensing_licenseKeys
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_factor, True, , 40, , HorizontalAlign.Center))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_licenseDate, , _h_licenseDate))
         _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_validUntil, , _h_validUntil))
-        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_schemeGUID, , _h_SchemeGUID, , _dmSchemes, _i_GUID, "Description"))
+        _gridCols.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_schemeGUID, True, _h_SchemeGUID, 0, _dmSchemes, _i_GUID, "Description", HorizontalAlign.NotSet, HorizontalAlign.NotSet))
 
         '- phones (1 child lvl)
         Dim gridTable_PhoneIDs As New GridTableView(rGrid)
@@ -411,8 +412,8 @@ Class editor_licensing_licenseKeys
             _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_winUser, , _h_winUser))
             _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_phoneStatusIcon, , , 16, HorizontalAlign.Right, HorizontalAlign.Right))
             _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_i_phoneStatus, , _h_phoneStatus))
-            _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_unregister, _rightEdit, , , GridButtonColumnType.ImageButton, _t_unregister, _a_unregister, "ico16_unregister.png"))
-            _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_delete, _rightEdit, , , GridButtonColumnType.ImageButton, _t_delete, _a_delete, "ico16_delete.png"))
+            _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_unregister, _rightEdit, "", 0, GridButtonColumnType.ImageButton, _t_unregister, _a_unregister, "ico16_unregister.png"))
+            _gridColsP.Add(New HelpersLanbeVia.RadGrid.GridColumn(_c_delete, _rightEdit, "", 0, GridButtonColumnType.ImageButton, _t_delete, _a_delete, "ico16_delete.png"))
         End With
 
         '- logs (2 child lvl)
@@ -593,8 +594,8 @@ Class editor_licensing_licenseKeys
             'x0.00
             dFactor = CDbl(dItem(_i_factor).Text)
             If IsNumeric(dFactor) Then
-                dFactor = HelpersTerziusPublic.Common.StringToDouble(CStr(dFactor))
-                dItem(_i_factor).Text = String.Format("(x{0})", HelpersTerziusPublic.Formatting.FormatDouble(CDbl(dFactor), 2))
+                dFactor = HelpersObnorelPublic.Common.StringToDouble(CStr(dFactor))
+                dItem(_i_factor).Text = String.Format("(x{0})", HelpersObnorelPublic.Formatting.FormatDouble(CDbl(dFactor), 2))
             End If
 
             'licence dates
@@ -616,7 +617,7 @@ Class editor_licensing_licenseKeys
                 sb.AppendFormat(" licenseYear=""{0}""", dLicenseDate.Year)
                 sb.AppendFormat(" licenseMonth=""{0}""", dLicenseDate.Month)
                 sb.AppendFormat(" licenseDay=""{0}""", dLicenseDate.Day)
-                sb.AppendFormat(" />{0}", HelpersTerziusPublic.Formatting.FormatDate(dValidUntil, vars.Language, False, False, False, True))
+                sb.AppendFormat(" />{0}", HelpersObnorelPublic.Formatting.FormatDate(dValidUntil, vars.Language, False, False, False, True))
                 dItem(_i_validUntil).Text = sb.ToString
             End If
 

@@ -44,7 +44,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
       End If
 
       _license = Application("AppVarName_License")
-      Dim pAgent As HelpersTerziusPublic.Structures.Agent = vars.agent
+      Dim pAgent As HelpersObnorelPublic.Structures.Agent = vars.agent
       ' Both rights also require licensing to be enabled in the installation's license.
       _rightShow = _license.Licensing.Enabled And PageRights.HasRight(pAgent, 135)
       _rightEdit = _license.Licensing.Enabled And PageRights.HasRight(pAgent, 136)
@@ -129,7 +129,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
     pSB.Append(NL & "")
 
     pSB.Append(NL & "});")
-    HelpersTerziusPublic.Scripts.RegisterBlockHeader(pSB.ToString, "js_editor_licensing_licensePricing")
+    HelpersObnorelPublic.Scripts.RegisterBlockHeader(pSB.ToString, "js_editor_licensing_licensePricing")
   End Sub
 
 #End Region
@@ -280,7 +280,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
         Catch
         End Try
 
-        Dim pUnitPrice As Double = HelpersTerziusPublic.Common.StringToDouble(pValues(pi_UnitPrice))
+        Dim pUnitPrice As Double = HelpersObnorelPublic.Common.StringToDouble(pValues(pi_UnitPrice))
         pBo = Queries2.Licensing.SaveLicensePricing(pGUID, hid_customerGUID.Value, hid_schemeGUID.Value, "", pCalculationStart, pUnitPrice)
 
       Case pc_delete

@@ -116,7 +116,7 @@ Public Class RadGrid
         End Sub
 
         '------------------------GridBoundColumn --------------------------------------------------------------
-        Sub New(_columnName As String, _visible As Boolean, _headerText As String, _width As Integer, _hAlignHeader As HorizontalAlign, _hAlignItem As HorizontalAlign)
+        Sub New(_columnName As String, Optional _visible As Boolean = True, Optional _headerText As String = "", Optional _width As Integer = 0, Optional _hAlignHeader As HorizontalAlign = HorizontalAlign.NotSet, Optional _hAlignItem As HorizontalAlign = HorizontalAlign.NotSet)
             ColumnType = ColumnType.BoundColumn
             ColumnName = _columnName
             Visible = _visible

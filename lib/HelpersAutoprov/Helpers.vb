@@ -19,7 +19,10 @@ Namespace HelpersAutoprov
 
         ''' <summary>The name of a table of the database.</summary>
         Public Shared Function GetTableName(ByVal table As AutoprovConsts.dbTables) As String
-            Return table.ToString.ToLower
+            Select Case table
+                Case AutoprovConsts.dbTables.Licensing : Return "licensekeys"
+                Case Else : Return table.ToString.ToLower
+            End Select
         End Function
 
     End Class

@@ -21,6 +21,29 @@ Namespace HelpersObnorelPublic
             Return size.ToString(If(u = 0, "0", "0.0"), Globalization.CultureInfo.InvariantCulture) & If(withUnit, " " & units(u), "")
         End Function
 
+        ''' <summary>A date as MySQL writes it: yyyy-MM-dd, with the time HH:mm:ss.</summary>
+        Public Shared Function MySqlDate(ByVal value As Date, ByVal withTime As Boolean) As String
+            Return value.ToString(If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"), Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>
+        ''' A date from its text: yyyy-MM-dd (with the time) or dd.MM.yyyy; 1899-12-31 where the text is
+        ''' no date.
+        ''' </summary>
+        Public Shared Function StringToDate(ByVal text As String) As Date
+            Dim d As Date
+            If Date.TryParseExact(If(text, "").Trim, New String() {"yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd", "dd.MM.yyyy", "d.M.yyyy", "dd.MM.yyyy HH:mm:ss"},
+                                  Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
+            Return New Date(1899, 12, 31)
+        End Function
+
+        ''' <summary>A number from its text, with "." or "," as the decimal point; 0 where it is none.</summary>
+        Public Shared Function StringToDouble(ByVal text As String) As Double
+            Dim d As Double
+            Double.TryParse(If(text, "").Trim.Replace(",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d)
+            Return d
+        End Function
+
         ''' <summary>The items joined by the separator.</summary>
         Public Shared Function ArrayToString(ByVal items As IEnumerable, ByVal separator As String) As String
             Return String.Join(separator, items.Cast(Of Object))
