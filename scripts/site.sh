@@ -7,5 +7,15 @@ SITE="$1"
 dotnet build "$ROOT/001_part/src/App.vbproj" -c Release -nologo -v q -o "$ROOT/.run/build" >"$ROOT/.run/build.log" 2>&1 || { cat "$ROOT/.run/build.log"; exit 1; }
 mkdir -p "$SITE/bin"
 (cd "$ROOT/web" && find . -type f ! -name '*.vb' ! -name 'config.ini' | while read -r f; do mkdir -p "$SITE/$(dirname "$f")"; cp "$f" "$SITE/$f"; done)
+mkdir -p "$SITE/temp_dev" && cp "$ROOT"/008_tempdev/src/temp_dev/*.aspx "$SITE/temp_dev/"
 cp "$ROOT"/.run/build/*.dll "$SITE/bin/"
+# The script libraries from their npm packages (package.json), at the paths that the pages use.
+[ -d "$ROOT/node_modules/kendo-ui-core" ] || (cd "$ROOT" && npm install --no-audit --no-fund >"$ROOT/.run/npm.log" 2>&1) || { cat "$ROOT/.run/npm.log"; exit 1; }
+M="$ROOT/node_modules"; mkdir -p "$SITE/js"
+cp "$M/jquery/dist/jquery.min.js" "$SITE/js/jquery.js"
+cp "$M/jquery-migrate/dist/jquery-migrate.min.js" "$SITE/js/jquery-migrate.js"
+cp "$M/jquery-ui-dist/jquery-ui.min.js" "$SITE/js/jquery-ui.js"
+cp "$M/jquery-ui-dist/jquery-ui.min.css" "$SITE/js/jquery-ui.css"
+cp "$M/tablednd/dist/jquery.tablednd.min.js" "$SITE/js/jquery.tablednd.js"
+cp "$M/kendo-ui-core/umd/kendo.ui.core.min.js" "$SITE/js/kendo.all.min.js"
 [ -f "$SITE/config.ini" ] || cp "$ROOT/web/config.ini" "$SITE/config.ini"

@@ -14,7 +14,7 @@ Public Class SchemesTests
         pHost.Sql("DELETE FROM schemes")
         pHost.Sql("DELETE FROM params")
         pHost.Sql("INSERT INTO schemes (GUID, Description, pollTimer) VALUES ('sa', 'Alpha', 60), ('sb', 'Beta', 0), ('sb2', 'Bravo', 0)")
-        pHost.Sql("INSERT INTO params (GUID, SchemeGUID, ParamPath, ParamValue) VALUES ('p1', 'sa', '\CompilerValue\ArchiveName', 'alpha')")
+        pHost.Sql("INSERT INTO params (GUID, SchemeGUID, ParamPath, ParamValue) VALUES ('p1', 'sa', 'ArchiveName', 'alpha')")
         pBrowser.SignIn("admin", "admin")
     End Sub
 

@@ -133,6 +133,8 @@ Public Class [Global]
             Exit Sub
         End If
         Dim C As HttpContext = HttpContext.Current
+        ' The application instance serves many requests, so an earlier request's message is cleared.
+        pApplicationErrorString = ""
 
         'leere(n) Application variablen
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_BaseURL", False)

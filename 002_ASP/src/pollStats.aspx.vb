@@ -68,7 +68,7 @@ Partial Class editor_phone_params_pollStats
 
             vars = Session("SessionVariables")
             If vars Is Nothing OrElse vars.agent.GUID = "" Then Response.Redirect("../../editor/builder/error.aspx")
-            Dim _agent As Structures.Agent = vars.agent
+            Dim _agent As HelpersObnorelPublic.Structures.Agent = vars.agent
             _rightShow = True
             _rightEdit = True
             PageRights.HasPageRights(_agent, _rightShow, _rightEdit, "You are not allowed to see this page!")

@@ -35,6 +35,13 @@ Namespace AutoprovConsts
         ninja_keys_request_license_calculation_hardcopy
     End Enum
 
+    ''' <summary>The kinds of a scheme's parameters (params.ParamType); ALL for every kind.</summary>
+    Public Enum ParamsTypes
+        ALL = -1
+        PARAMS = 0
+        VARS = 1
+    End Enum
+
     ''' <summary>The poll indexes of a scheme.</summary>
     Public Enum Polls
         Poll1 = 0

@@ -57,8 +57,8 @@ Namespace Consts
 
         Public Class CSS
             Public Const jQRangeSliders As String = "~/js/jQRangeSliders/iThing.css"
-            Public Const kendoCommon As String = "~/js/kendo/kendo.common.min.css"
-            Public Const kendoSilver As String = "~/js/kendo/kendo.silver.min.css"
+            Public Const kendoCommon As String = "~/skins/kendo/kendo.common.min.css"
+            Public Const kendoSilver As String = "~/skins/kendo/kendo.silver.min.css"
         End Class
 
     End Class

@@ -29,6 +29,11 @@ Namespace Helpers
         Public Shared Property BuildInfo As String = ""
         Public Shared Property BuildDate As Date
 
+        ''' <summary>The scheme and the setup's extension as the data of the GenerateSoftware service (URL-safe Base64).</summary>
+        Public Shared Function getCodedScheme(ByVal schemeGUID As String, ByVal fileExtension As String) As String
+            Return Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(schemeGUID & fileExtension)).Replace("+", "-").Replace("/", "_").TrimEnd("="c)
+        End Function
+
         ''' <summary>Sets BuildInfo and BuildDate from the newest setup of the scheme (withTime: the date with its time).</summary>
         Public Shared Sub getBuildVersionNumber(ByVal softwareFolderPath As String, ByVal schemeGUID As String, ByVal withTime As Boolean)
             BuildInfo = NoVersionInfoText

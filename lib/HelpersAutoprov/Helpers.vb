@@ -27,7 +27,7 @@ Namespace HelpersAutoprov
 
     End Class
 
-    Public Class Software
+    Partial Public Class Software
 
         ''' <summary>Appends the name=value pairs to a fetch URL's query string ("?" before the first).</summary>
         Public Shared Sub BuildFetchUrlQS(ByVal sb As StringBuilder, ByVal names As String(), ByVal values As String())

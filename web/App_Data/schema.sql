@@ -116,3 +116,10 @@ CREATE TABLE IF NOT EXISTS maillistsdetailnumbers (
   MaillistGUID VARCHAR(32) NOT NULL DEFAULT '',
   Number VARCHAR(64) NOT NULL DEFAULT ''
 );
+-- The setup templates of the brands: their files are BRAND/VERSION_BUILD.exe in the templates folder.
+CREATE TABLE IF NOT EXISTS setuptemplates (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  BrandID INT NOT NULL DEFAULT 0,
+  Version VARCHAR(32) NOT NULL DEFAULT '',
+  Build VARCHAR(32) NOT NULL DEFAULT ''
+);

@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="setup.aspx.vb" Inherits="temp_dev_setup" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="temp_dev_setup" %>
 
 <!DOCTYPE html>
 

@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="xxxxxxx.aspx.vb" Inherits="temp_dev_xxxxxxx" ValidateRequestMode="Disabled" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="temp_dev_xxxxxxx" %>
 
 <!DOCTYPE html>
 

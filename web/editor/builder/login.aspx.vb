@@ -18,7 +18,7 @@ Public Class editor_builder_login
         End If
         Dim r As DataRow = dt.Rows(0)
         Dim vars As New SessionVars
-        vars.agent = New Structures.Agent(CStr(r("GUID")), CType(r("AgentType"), HelpersObnorelPublic.Enums.AgentType), txt_Username.Text, "", CStr(r("Firstname")), CStr(r("Lastname")), "", Now)
+        vars.agent = New HelpersObnorelPublic.Structures.Agent(CStr(r("GUID")), CType(r("AgentType"), HelpersObnorelPublic.Enums.AgentType), txt_Username.Text, "", CStr(r("Firstname")), CStr(r("Lastname")), "", Now)
         vars.agent.Schemes.AddRange(CStr(r("Schemes")).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries))
         Session("SessionVariables") = vars
         Dim lic As HelpersAutoprov.XLicense.Lic = CType(Application("AppVarName_License"), HelpersAutoprov.XLicense.Lic)
