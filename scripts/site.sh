@@ -18,4 +18,8 @@ cp "$M/jquery-ui-dist/jquery-ui.min.js" "$SITE/js/jquery-ui.js"
 cp "$M/jquery-ui-dist/jquery-ui.min.css" "$SITE/js/jquery-ui.css"
 cp "$M/tablednd/dist/jquery.tablednd.min.js" "$SITE/js/jquery.tablednd.js"
 cp "$M/kendo-ui-core/umd/kendo.ui.core.min.js" "$SITE/js/kendo.all.min.js"
+R="$M/jqrangeslider"; mkdir -p "$SITE/js/jQRangeSliders"
+cat "$R"/jQRangeSliderMouseTouch.js "$R"/jQRangeSliderDraggable.js "$R"/jQRangeSlider.js "$R"/jQRangeSliderHandle.js "$R"/jQRangeSliderBar.js \
+    "$R"/jQRangeSliderLabel.js "$R"/jQDateRangeSlider.js "$R"/jQDateRangeSliderHandle.js "$R"/jQEditRangeSlider.js "$R"/jQEditRangeSliderLabel.js >"$SITE/js/jQAllRangeSliders-min.js"
+cp "$R/css/iThing.css" "$SITE/js/jQRangeSliders/iThing.css"
 [ -f "$SITE/config.ini" ] || cp "$ROOT/web/config.ini" "$SITE/config.ini"

@@ -204,7 +204,7 @@ Partial Class editor_licensing_licenseCalculation
     sql.AppendFormat("SELECT DISTINCT(SchemeGUID) FROM {0} WHERE CustomerGUID='{1}'", DBTables.requestHistory, EscapeSql(customerGUID))
     Dim dt As ArrayList = SQL2.GetArrayList(sql)
     Dim txt As String = ""
-    Dim xmlFilename As String = Path.Combine("C:\NinjaAutoprovAppData\", "extern_scheme_definitions.xml")
+    Dim xmlFilename As String = Path.Combine(AutoprovLibs.v2.Config.GetConfig(False).AppDataFolder, "extern_scheme_definitions.xml")
     Dim xml As String = InOut.ReadTextData(xmlFilename, txt)
     Dim db As ExternSchemesDefinition = HelpersObnorelPublic.Data.XMLtoGeneric(Of ExternSchemesDefinition)(xml, "extern_schemes")
     cmb_schemes.Items.Clear()
@@ -645,14 +645,7 @@ Partial Class editor_licensing_licenseCalculation
                   div.InnerHtml = String.Format("Could not generate calculation for month: {0:00}/{1}. No pricing found this month.", m, y)
                   Me.div_licenseCalculation_console.Controls.AddAt(0, div)
                 Else
-                  Dim unitPrice As Double = lp.UnitPrice
-                  Dim licenseRequestCalculation As New List(Of Objects.objLicenseRequestCalculation)()
-                  Dim mMonth As DateTime = New DateTime(y, m, 1)
-                  licenseRequestCalculation = CalculateThisMonth(customerGUID, schemeGUID, mMonth, unitPrice)
-                  'sort it out correctly
-                  licenseRequestCalculation.Sort(Function(first, second) first.InvoiceNumber.CompareTo(second.InvoiceNumber))
-                  'save into hardcopy
-                  Queries.HardcopySave(guid, customerGUID, schemeGUID, mMonth, licenseRequestCalculation, customerItem, schemeItem)
+                  guid = CalculateMonth(customerGUID, schemeGUID, New DateTime(y, m, 1), lp.UnitPrice, customerItem, schemeItem)
                 End If
               Else
                 'found in db
@@ -668,7 +661,23 @@ Partial Class editor_licensing_licenseCalculation
 
   End Sub
 
-  Private Function CalculateThisMonth(ByVal customerGUID As String, _
+  ''' <summary>
+  ''' Calculates the month at the unit price and saves its hard copy; the hard copy's GUID. The
+  ''' server-side page and the calculation handler of the client-side page both calculate through it.
+  ''' </summary>
+  Friend Shared Function CalculateMonth(ByVal customerGUID As String, ByVal schemeGUID As String, ByVal mMonth As DateTime, ByVal unitPrice As Double,
+                                        ByVal customerItem As RadComboBoxItem, ByVal schemeItem As RadComboBoxItem) As String
+                  Dim guid As String = ""
+                  Dim licenseRequestCalculation As New List(Of Objects.objLicenseRequestCalculation)()
+                  licenseRequestCalculation = CalculateThisMonth(customerGUID, schemeGUID, mMonth, unitPrice)
+                  'sort it out correctly
+                  licenseRequestCalculation.Sort(Function(first, second) first.InvoiceNumber.CompareTo(second.InvoiceNumber))
+                  'save into hardcopy
+                  Queries.HardcopySave(guid, customerGUID, schemeGUID, mMonth, licenseRequestCalculation, customerItem, schemeItem)
+                  Return guid
+  End Function
+
+  Private Shared Function CalculateThisMonth(ByVal customerGUID As String, _
                                      ByVal schemeGUID As String, _
                                      ByVal thisMonth As DateTime, _
                                      ByVal unitPrice As Double) As List(Of Objects.objLicenseRequestCalculation)
@@ -731,7 +740,7 @@ Partial Class editor_licensing_licenseCalculation
         'not in 'last month', we have just a 'first month update', or
         'this licence was in the 'last month sum', and we have, that's OK, but may be updated :-/        
         Dim lmc_prev As Objects.objLicenseRequestCalculation = lastMonthCalculations.Find(Function(x) (x.InvoiceNumber = invoiceNumber) And (x.CustomerNumber = customerNumber) And (x.LicenseKey = licenseKey))
-        If (quantity < lmc_prev.Quantity) Then
+        If (lmc_prev Is Nothing) OrElse (quantity < lmc_prev.Quantity) Then
           'but not in the updates, registering updates, but rendering the last day calculation
           Queries.SaveCalculationUpdate(customerGUID, schemeGUID, invoiceNumber, customerNumber, licenseKey, rh.Quantity, thisMonth.AddMonths(2))
         Else
@@ -748,7 +757,7 @@ Partial Class editor_licensing_licenseCalculation
     Return licenseRequestCalculation
   End Function
 
-  Private Sub GetData(ByVal customerGUID As String, _
+  Private Shared Sub GetData(ByVal customerGUID As String, _
                       ByVal schemeGUID As String, _
                       ByVal thisMonth As DateTime, _
                       ByVal unitPrice As Double, _

@@ -70,7 +70,7 @@ Partial Class editor_licensing_licenseCalculationBIS
 
         Dim errorInfo As String = ""
         Dim filename As String = "extern_scheme_definitions.xml"
-        Dim fPath As String = IO.Path.Combine("C:\NinjaAutoprovAppData\", filename)
+        Dim fPath As String = IO.Path.Combine(AutoprovLibs.v2.Config.GetConfig(False).AppDataFolder, filename)
         Dim fXML As String = InOut.ReadTextData(fPath, errorInfo)
         Dim extern_schemes As AutoprovLibs.v2.Structures.ExternSchemesDefinition = XMLtoGeneric(Of AutoprovLibs.v2.Structures.ExternSchemesDefinition)(fXML, "extern_schemes")
 

@@ -1,5 +1,8 @@
 Imports System.Web.UI.WebControls
 Imports System.Drawing
+Imports HelpersObnorelPublic
+Imports HelpersLanbeVia
+Imports AutoprovConsts
 
 Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Page
 
@@ -141,7 +144,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
     _initPage()  'important
     '--- general
     RadGrid.SetGeneralSettings(rGrid, True, "Default", 360, 0)
-    Style.RadGrid.SetStyle_Autoprov()
+    HelpersLanbeVia.Style.RadGrid.SetStyle_Autoprov()
 
     RadGrid.ImgFolder = Consts.URLs.Images.FolderPath
     RadGrid.ImgURLEdit = "ico16_edit.png"
@@ -258,7 +261,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
         ' together.
         e.Item.OwnerTableView.OwnerGrid.EditIndexes.Clear()
 
-      Case pc_edit
+      Case "Edit"
         ' The reverse of InitInsert: an open insert row is closed when editing starts.
         e.Item.OwnerTableView.IsItemInserted = False
 

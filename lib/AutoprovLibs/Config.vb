@@ -10,6 +10,8 @@ Namespace AutoprovLibs.v2
             Public AppCheckDB As Boolean
             ''' <summary>The least refresh time of the poll statistics, in seconds.</summary>
             Public PollCounterTimer As Integer
+            ''' <summary>The folder of the application's data files (AppDataFolder, in the site's folder where it is relative).</summary>
+            Public AppDataFolder As String = ""
         End Class
 
     End Namespace
@@ -24,6 +26,7 @@ Namespace AutoprovLibs.v2
                 Dim c As New Structures.Config
                 c.AppCheckDB = ConfigIni.ReadValue("Application", "AppCheckDB", "True").Equals("True", StringComparison.OrdinalIgnoreCase)
                 c.PollCounterTimer = CInt(Val(ConfigIni.ReadValue("Application", "PollCounterTimer", "60")))
+                c.AppDataFolder = IO.Path.Combine(ConfigIni.AppRoot, ConfigIni.ReadValue("Application", "AppDataFolder", "App_Data"))
                 pConfig = c
             End If
             Return pConfig

@@ -3,17 +3,17 @@ Imports HelpersObnorelPublic
 
 Namespace HelpersAutoprov
 
-    Public Class Common
+    Public Module Common
 
         ''' <summary>
         ''' Whether the agent is a super admin of a licensed installation: the licence names a customer
         ''' and the agent is the owner or a super admin.
         ''' </summary>
-        Public Shared Function IsMelvaRexSuperAdmin(ByVal customerGUID As String, ByVal agentType As HelpersObnorelPublic.Enums.AgentType) As Boolean
+        Public Function IsMelvaRexSuperAdmin(ByVal customerGUID As String, ByVal agentType As HelpersObnorelPublic.Enums.AgentType) As Boolean
             Return customerGUID > "" AndAlso agentType <= HelpersObnorelPublic.Enums.AgentType.SuperAdmin
         End Function
 
-    End Class
+    End Module
 
     Public Class DB
 
@@ -21,6 +21,19 @@ Namespace HelpersAutoprov
         Public Shared Function GetTableName(ByVal table As AutoprovConsts.dbTables) As String
             Select Case table
                 Case AutoprovConsts.dbTables.Licensing : Return "licensekeys"
+                Case AutoprovConsts.dbTables.TblLicensingRequestHistory, AutoprovConsts.dbTables.ninjaKeysRequestLicenseHistory
+                    Return "ninja_keys_request_license_history"
+                Case AutoprovConsts.dbTables.TblLicenseRequestHistoryDistinctCustomerTMP, AutoprovConsts.dbTables.ninjaKeysRequestLicenseSecurityClientCRM
+                    Return "ninja_keys_request_license_security_client_crm"
+                Case AutoprovConsts.dbTables.TblLicenseRequestCalculation, AutoprovConsts.dbTables.ninjaKeysRequestLicenseCalculation
+                    Return "ninja_keys_request_license_calculation"
+                Case AutoprovConsts.dbTables.TblLicenseRequestCalculationHardcopy, AutoprovConsts.dbTables.ninjaKeysRequestLicenseCalculationHardcopy,
+                     AutoprovConsts.dbTables.ninja_keys_request_license_calculation_hardcopy
+                    Return "ninja_keys_request_license_calculation_hardcopy"
+                Case AutoprovConsts.dbTables.TblLicenseRequestCalculationUpdatesTMP, AutoprovConsts.dbTables.ninjaKeysRequestLicenseCalculationUpdates
+                    Return "ninja_keys_request_license_calculation_updates"
+                Case AutoprovConsts.dbTables.TblLicenseRequestCalculationCancellationsTMP, AutoprovConsts.dbTables.ninjaKeysRequestLicenseCalculationCancellations
+                    Return "ninja_keys_request_license_calculation_cancellations"
                 Case Else : Return table.ToString.ToLower
             End Select
         End Function

@@ -40,6 +40,31 @@ Namespace HelpersObnorelPublic
             End Using
         End Function
 
+        ''' <summary>The rows as objects of the type: each column fills the field or property of its name.</summary>
+        Public Shared Function DataTableToList(Of T As New)(ByVal dt As DataTable) As List(Of T)
+            Dim list As New List(Of T)
+            For Each r As DataRow In dt.Rows
+                Dim item As New T
+                For Each c As DataColumn In dt.Columns
+                    Dim v As Object = If(IsDBNull(r(c)), Nothing, r(c))
+                    Dim f As Reflection.FieldInfo = GetType(T).GetField(c.ColumnName)
+                    If f IsNot Nothing Then f.SetValue(item, If(v Is Nothing, Nothing, Convert.ChangeType(v, f.FieldType)))
+                    Dim p As Reflection.PropertyInfo = GetType(T).GetProperty(c.ColumnName)
+                    If p IsNot Nothing AndAlso p.CanWrite Then p.SetValue(item, If(v Is Nothing, Nothing, Convert.ChangeType(v, p.PropertyType)), Nothing)
+                Next
+                list.Add(item)
+            Next
+            Return list
+        End Function
+
+        ''' <summary>An object of the type from its XML, whose root element has that name.</summary>
+        Public Shared Function XMLtoGeneric(Of T)(ByVal xml As String, ByVal rootName As String) As T
+            Dim serializer As New Xml.Serialization.XmlSerializer(GetType(T), New Xml.Serialization.XmlRootAttribute(rootName))
+            Using reader As New StringReader(xml)
+                Return CType(serializer.Deserialize(reader), T)
+            End Using
+        End Function
+
         ''' <summary>Reads back what SerializeDataset wrote; Nothing for bytes of another kind.</summary>
         Friend Shared Function DeserializeDataset(ByVal data As Byte(), ByVal key As String) As DataSet
             If data Is Nothing OrElse data.Length <= Header.Length OrElse Not data.Take(Header.Length).SequenceEqual(Header) Then Return Nothing

@@ -46,6 +46,16 @@ Namespace HelpersObnorelPublic
 
     Public Class InOut
 
+        ''' <summary>The text of the file; "" where it can't be read, the reason in errorInfo.</summary>
+        Public Shared Function ReadTextData(ByVal path As String, ByRef errorInfo As String) As String
+            Try
+                Return File.ReadAllText(path)
+            Catch ex As Exception
+                errorInfo = ex.Message
+                Return ""
+            End Try
+        End Function
+
         ''' <summary>The first length bytes of the stream.</summary>
         Public Shared Function StreamToByteArray(ByVal stream As Stream, ByVal length As Integer) As Byte()
             Dim data(length - 1) As Byte

@@ -3,7 +3,7 @@ Imports MySqlConnector
 Namespace HelpersObnorelPublic
 
     ''' <summary>The database access of the application: a MySQL/MariaDB database named in config.ini.</summary>
-    Public Class SQL2
+    Partial Public Class SQL2
 
         Public Enum DataBaseType
             NotDefined = 0

@@ -84,6 +84,22 @@ Namespace HelpersObnorelPublic
             Return sb.Append(" />").ToString
         End Function
 
+        ''' <summary>The HTML of a control.</summary>
+        Public Shared Function RenderControl(ByVal control As Web.UI.Control) As String
+            Using sw As New IO.StringWriter, writer As New Web.UI.HtmlTextWriter(sw)
+                control.RenderControl(writer)
+                Return sw.ToString
+            End Using
+        End Function
+
+        ''' <summary>Adds a cell with the text to the table's last row, or to a new row.</summary>
+        Public Shared Sub AddTD(ByVal table As Web.UI.WebControls.Table, ByVal newRow As Boolean, ByVal text As String, Optional ByVal cssClass As String = "", Optional ByVal colspan As Integer = 1)
+            If newRow OrElse table.Rows.Count = 0 Then table.Rows.Add(New Web.UI.WebControls.TableRow)
+            Dim td As New Web.UI.WebControls.TableCell With {.Text = text, .ColumnSpan = colspan}
+            If cssClass > "" Then td.CssClass = cssClass
+            table.Rows(table.Rows.Count - 1).Cells.Add(td)
+        End Sub
+
         ''' <summary>A link around the given markup.</summary>
         Public Shared Function LinkTag(ByVal url As String, ByVal content As String, ByVal cssClass As String, ByVal target As LinkTarget) As String
             Return String.Format("<a href=""{0}"" target=""_{1}""{2}>{3}</a>", HttpUtility.HtmlAttributeEncode(url), target, If(cssClass > "", " class=""" & cssClass & """", ""), content)

@@ -12,7 +12,7 @@ Namespace Queries2
 
     End Class
 
-    Public Class Licensing
+    Partial Public Class Licensing
 
         ''' <summary>
         ''' The page of licence keys that the filter asks for (newest first), the phone IDs of those keys

@@ -192,6 +192,8 @@ Namespace Telerik.Web.UI
         Public Property DropDownWidth As Unit
         Public Property MaxHeight As Unit
         Public Property OnClientSelectedIndexChanged As String = ""
+        Public Property OnClientSelectedIndexChanging As String = ""
+        Public Property Label As String = ""
         Private pOld As RadComboBoxItem
 
         Public Sub New()
@@ -287,6 +289,11 @@ Namespace Telerik.Web.UI
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
             Page.RegisterRequiresPostBack(Me)
+        End Sub
+
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            If Label > "" Then writer.Write("<label for=""{0}"">{1}</label> ", ClientID, HttpUtility.HtmlEncode(Label))
+            MyBase.Render(writer)
         End Sub
 
         Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
