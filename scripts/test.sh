@@ -10,4 +10,8 @@ rm -rf "$SITE"
 sed -i 's/^Database=.*/Database=autoprov_test/' "$SITE/config.ini"
 "$ROOT/scripts/db.sh" "$SITE/config.ini"
 export MONO_IOMAP=all
-dotnet test "$ROOT/tests/Tests.vbproj" -nologo -v q
+set +e
+dotnet test "$ROOT/tests/Tests.vbproj" -nologo -v q | tee "$ROOT/.run/test.log"
+rc=${PIPESTATUS[0]}
+sed -n 's/.*Failed: *\([0-9]*\), Passed: *\([0-9]*\),.*/\2 passed, \1 failed/p' "$ROOT/.run/test.log" | tail -1
+exit $rc

@@ -31,7 +31,6 @@ Namespace Telerik.Web.UI
 
     Public Class AjaxClientEvents
         Public Property OnRequestStart As String = ""
-        Public Property OnResponseEnd As String = ""
     End Class
 
     ''' <summary>Stand-in: the page posts back as a whole; ResponseScripts run when the page loads.</summary>
@@ -40,33 +39,18 @@ Namespace Telerik.Web.UI
         Public ReadOnly Property AjaxSettings As New AjaxSettingsCollection
         Public ReadOnly Property ClientEvents As New AjaxClientEvents
         Public ReadOnly Property ResponseScripts As New List(Of String)
-        Public Property DefaultLoadingPanelID As String = ""
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
             If ResponseScripts.Count > 0 Then Page.ClientScript.RegisterStartupScript(GetType(RadAjaxManager), ClientID, String.Join(";" & vbCrLf, ResponseScripts) & ";", True)
         End Sub
 
-        Public Shared Function GetCurrent(ByVal page As Page) As RadAjaxManager
-            Return FindIn(page)
-        End Function
-
-        Private Shared Function FindIn(ByVal c As Control) As RadAjaxManager
-            If TypeOf c Is RadAjaxManager Then Return CType(c, RadAjaxManager)
-            For Each child As Control In c.Controls
-                Dim m As RadAjaxManager = FindIn(child)
-                If m IsNot Nothing Then Return m
-            Next
-            Return Nothing
-        End Function
     End Class
 
     ''' <summary>Stand-in: renders nothing.</summary>
     Public Class RadAjaxLoadingPanel
         Inherits WebControl
         Public Property Skin As String = ""
-        Public Property Transparency As Integer
-        Public Property IsSticky As Boolean
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
         End Sub
     End Class
@@ -78,11 +62,6 @@ Namespace Telerik.Web.UI
     ''' <summary>Stand-in: a window opens its URL in a browser window (see the page script radWin shim).</summary>
     Public Class RadWindow
         Inherits WebControl
-        Public Property NavigateUrl As String = ""
-        Public Property Title As String = ""
-        Public Property VisibleOnPageLoad As Boolean
-        Public Property Modal As Boolean
-        Public Property Behaviors As Integer
         Public Property Skin As String = ""
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
         End Sub
@@ -102,8 +81,6 @@ Namespace Telerik.Web.UI
         <PersistenceMode(PersistenceMode.InnerProperty)>
         Public ReadOnly Property Windows As New RadWindowCollection
         Public Property Skin As String = ""
-        Public Property VisibleStatusbar As Boolean
-        Public Property ReloadOnShow As Boolean
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
@@ -161,16 +138,6 @@ Namespace Telerik.Web.UI
 
     Public Class RadComboBoxSelectedIndexChangedEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Text As String
-        Public ReadOnly Property Value As String
-        Public ReadOnly Property OldText As String
-        Public ReadOnly Property OldValue As String
-        Friend Sub New(ByVal text As String, ByVal value As String, ByVal oldText As String, ByVal oldValue As String)
-            Me.Text = text
-            Me.Value = value
-            Me.OldText = oldText
-            Me.OldValue = oldValue
-        End Sub
     End Class
 
     ''' <summary>A combo box rendered as an HTML select; its selected value posts back under its UniqueID.</summary>
@@ -185,16 +152,8 @@ Namespace Telerik.Web.UI
         Public Property DataTextField As String = ""
         Public Property DataValueField As String = ""
         Public Property Skin As String = ""
-        Public Property EmptyMessage As String = ""
-        Public Property MarkFirstMatch As Boolean
-        Public Property AllowCustomText As Boolean
-        Public Property Filter As Integer
-        Public Property DropDownWidth As Unit
-        Public Property MaxHeight As Unit
-        Public Property OnClientSelectedIndexChanged As String = ""
         Public Property OnClientSelectedIndexChanging As String = ""
         Public Property Label As String = ""
-        Private pOld As RadComboBoxItem
 
         Public Sub New()
             MyBase.New(HtmlTextWriterTag.Select)
@@ -204,31 +163,6 @@ Namespace Telerik.Web.UI
             Get
                 Dim s As RadComboBoxItem = Items.Find(Function(i) i.Selected)
                 Return If(s, Items.FirstOrDefault)
-            End Get
-        End Property
-
-        Public Property SelectedValue As String
-            Get
-                Return If(SelectedItem Is Nothing, "", SelectedItem.Value)
-            End Get
-            Set(value As String)
-                Dim it As RadComboBoxItem = FindItemByValue(value)
-                If it IsNot Nothing Then Select1(it)
-            End Set
-        End Property
-
-        Public Property SelectedIndex As Integer
-            Get
-                Return Items.IndexOf(SelectedItem)
-            End Get
-            Set(value As Integer)
-                If value >= 0 AndAlso value < Items.Count Then Select1(Items(value))
-            End Set
-        End Property
-
-        Public ReadOnly Property Text As String
-            Get
-                Return If(SelectedItem Is Nothing, "", SelectedItem.Text)
             End Get
         End Property
 
@@ -242,9 +176,6 @@ Namespace Telerik.Web.UI
             Return Items.Find(Function(i) i.Value = value)
         End Function
 
-        Public Function FindItemByText(ByVal text As String) As RadComboBoxItem
-            Return Items.Find(Function(i) i.Text = text)
-        End Function
 
         Public Overrides Sub DataBind()
             MyBase.DataBind()
@@ -277,13 +208,12 @@ Namespace Telerik.Web.UI
             Dim v As String = postCollection(postDataKey)
             Dim it As RadComboBoxItem = FindItemByValue(v)
             If it Is Nothing OrElse it Is SelectedItem Then Return False
-            pOld = SelectedItem
             Select1(it)
             Return True
         End Function
 
         Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
-            RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs(SelectedItem.Text, SelectedItem.Value, If(pOld Is Nothing, "", pOld.Text), If(pOld Is Nothing, "", pOld.Value)))
+            RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs)
         End Sub
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
@@ -328,14 +258,12 @@ Namespace Telerik.Web.UI
 
     Public Class DateInputSettings
         Public Property DisplayDateFormat As String = "d"
-        Public Property DateFormat As String = "d"
         Public Property MinDate As Date = New Date(1900, 1, 1)
         Public Property Enabled As Boolean = True
     End Class
 
     Public Class CalendarClientEvents
         Public Property OnDateClick As String = ""
-        Public Property OnDateSelected As String = ""
     End Class
 
     ''' <summary>A text input for a date in the ISO form yyyy-MM-dd; its value posts back under its UniqueID.</summary>

@@ -69,7 +69,6 @@ Namespace Telerik.Web.UI
         Inherits GridColumn
         Public Property DataField As String = ""
         Public Property DataFormatString As String = ""
-        Public Property [ReadOnly] As Boolean
 
         Friend Overrides ReadOnly Property ValueField As String
             Get
@@ -82,7 +81,6 @@ Namespace Telerik.Web.UI
         End Sub
 
         Friend Overrides Function CreateEditor(ByVal cell As TableCell, ByVal value As Object) As GridColumnEditorBase
-            If [ReadOnly] Then Return Nothing
             Dim tb As New TextBox With {.ID = "TB_" & UniqueName}
             If value IsNot Nothing AndAlso Not IsDBNull(value) Then tb.Text = String.Format(If(DataFormatString > "", DataFormatString, "{0}"), value)
             cell.Controls.Add(tb)

@@ -28,17 +28,6 @@ Namespace Telerik.Web.UI
         ''' <summary>Whether the row's detail tables are shown.</summary>
         Public Property Expanded As Boolean
 
-        ''' <summary>Whether the row is edited; setting it edits the row at the next binding.</summary>
-        Public Property Edit As Boolean
-            Get
-                Return OwnerTableView.OwnerGrid.EditIndexes.Contains(ItemIndex)
-            End Get
-            Set(value As Boolean)
-                OwnerTableView.OwnerGrid.EditIndexes.Remove(ItemIndex)
-                If value Then OwnerTableView.OwnerGrid.EditIndexes.Add(ItemIndex)
-            End Set
-        End Property
-
         ''' <summary>A button's command in the row becomes the grid's ItemCommand.</summary>
         Protected Overrides Function OnBubbleEvent(ByVal source As Object, ByVal args As EventArgs) As Boolean
             If TypeOf args Is CommandEventArgs Then
@@ -133,7 +122,6 @@ Namespace Telerik.Web.UI
     ''' <summary>The row that holds a row's detail tables.</summary>
     Public Class GridNestedViewItem
         Inherits GridItem
-        Public ReadOnly Property NestedTableViews As New List(Of GridTableView)
         Friend ParentItem As GridDataItem
         Friend Sub New(ByVal owner As GridTableView, ByVal parent As GridDataItem)
             MyBase.New(owner, parent.ItemIndex)

@@ -86,9 +86,8 @@ Namespace Telerik.Web.UI
         Public Property GroupLoadMode As GridGroupLoadMode
         Public Property GroupsDefaultExpanded As Boolean = True
         Public Property ShowHeader As Boolean = True
-        Public Property NoRecordsTemplate As ITemplate
         ''' <summary>The row whose detail table this is; Nothing for the master table.</summary>
-        Public Property ParentItem As GridDataItem
+        Friend Property ParentItem As GridDataItem
         ''' <summary>The detail table that this one was made from for its parent row.</summary>
         Friend Template As GridTableView
 
@@ -141,11 +140,11 @@ Namespace Telerik.Web.UI
 
         Private ReadOnly Property Paged As Boolean
             Get
-                Return IsMaster AndAlso (AllowPaging OrElse OwnerGrid.AllowPaging)
+                Return IsMaster AndAlso AllowPaging
             End Get
         End Property
 
-        Public ReadOnly Property PageCount As Integer
+        Friend ReadOnly Property PageCount As Integer
             Get
                 Return Math.Max(1, CInt(Math.Ceiling(pTotal / Math.Max(1, PageSize))))
             End Get
@@ -269,7 +268,6 @@ Namespace Telerik.Web.UI
                     Controls.Add(nested)
                     For d As Integer = 0 To DetailTables.Count - 1
                         Dim v As GridTableView = DetailTables(d).CopyFor(item, "d" & d)
-                        nested.NestedTableViews.Add(v)
                         cell.Controls.Add(v)
                         v.BuildItems()
                     Next
@@ -280,7 +278,7 @@ Namespace Telerik.Web.UI
                 Dim cell As New TableCell With {.ColumnSpan = Math.Max(1, VisibleColumnCount())}
                 empty.Cells.Add(cell)
                 Controls.Add(empty)
-                If NoRecordsTemplate IsNot Nothing Then NoRecordsTemplate.InstantiateIn(cell) Else cell.Text = "No records to display."
+                cell.Text = "No records to display."
             End If
             If Paged AndAlso PagerStyle.Position <> GridPagerPosition.Top Then AddPager("pgrBottom")
             If CommandItemDisplay = GridCommandItemDisplay.Bottom OrElse CommandItemDisplay = GridCommandItemDisplay.TopAndBottom Then AddCommandItem("cmdBottom")

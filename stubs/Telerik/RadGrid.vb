@@ -48,12 +48,10 @@ Namespace Telerik.Web.UI
     Public Class GridCommandEventArgs
         Inherits CommandEventArgs
         Public ReadOnly Property Item As GridItem
-        Public ReadOnly Property CommandSource As Object
         Public Property Canceled As Boolean
         Friend Sub New(ByVal item As GridItem, ByVal source As Object, ByVal args As CommandEventArgs)
             MyBase.New(args)
             Me.Item = item
-            CommandSource = source
         End Sub
     End Class
 
@@ -127,7 +125,6 @@ Namespace Telerik.Web.UI
         Public Property EnableEmbeddedSkins As Boolean = True
         Public Property Skin As String = "Default"
         Public Property ShowGroupPanel As Boolean
-        Public Property AllowPaging As Boolean
         Private pBound As Boolean
         Private pRebindReason As GridRebindReason = GridRebindReason.InitialLoad
         Private pNeedsBind As Boolean = True
@@ -192,10 +189,6 @@ Namespace Telerik.Web.UI
         Public Sub Rebind()
             pNeedsBind = True
             pRebindReason = GridRebindReason.ExplicitRebind
-        End Sub
-
-        Public Overrides Sub DataBind()
-            Bind(GridRebindReason.ExplicitRebind)
         End Sub
 
         ''' <summary>On a postback the rows are made again before the events of their buttons are raised.</summary>
