@@ -27,8 +27,8 @@ Public Class Browser
         Return Send("GET", url, Nothing, Nothing)
     End Function
 
-    ''' <summary>Posts the last page's form (its hidden fields) back with the given fields.</summary>
-    Public Function Post(url As String, fields As Dictionary(Of String, String)) As SiteHost.Answer
+    ''' <summary>The last page's hidden fields with the given fields.</summary>
+    Private Function FormFields(fields As Dictionary(Of String, String)) As Dictionary(Of String, String)
         Dim all As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Last.Text, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
             all(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
@@ -36,6 +36,12 @@ Public Class Browser
         For Each f In fields
             all(f.Key) = f.Value
         Next
+        Return all
+    End Function
+
+    ''' <summary>Posts the last page's form (its hidden fields) back with the given fields.</summary>
+    Public Function Post(url As String, fields As Dictionary(Of String, String)) As SiteHost.Answer
+        Dim all As Dictionary(Of String, String) = FormFields(fields)
         Dim body As String = String.Join("&", all.Select(Function(f) HttpUtility.UrlEncode(f.Key) & "=" & HttpUtility.UrlEncode(f.Value)))
         Return Send("POST", url, Text.Encoding.UTF8.GetBytes(body), "application/x-www-form-urlencoded")
     End Function
@@ -43,13 +49,7 @@ Public Class Browser
     ''' <summary>Posts the last page's form as multipart/form-data with a file in the file field.</summary>
     Public Function PostFile(url As String, fields As Dictionary(Of String, String), fileField As String, fileName As String, content As Byte()) As SiteHost.Answer
         Dim boundary As String = "----b" & Guid.NewGuid.ToString("N")
-        Dim all As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(Last.Text, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
-            all(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        For Each f In fields
-            all(f.Key) = f.Value
-        Next
+        Dim all As Dictionary(Of String, String) = FormFields(fields)
         Dim ms As New IO.MemoryStream
         Dim write As Action(Of String) = Sub(t) ms.Write(Text.Encoding.UTF8.GetBytes(t), 0, Text.Encoding.UTF8.GetByteCount(t))
         For Each f In all
