@@ -41,9 +41,12 @@ Public Class LicenseCalculationTests
     End Sub
 
     Private Function PdfText(month As Integer) As String
-        Dim pdf As Byte() = CType(pHost.Sql("SELECT PDF FROM ninja_keys_request_license_calculation_hardcopy WHERE MONTH(CalculationMonth) = @p0", month).Rows(0)(0), Byte())
+        Dim pdf As Byte() = CType(pHost.Sql("SELECT PDF FROM ninja_keys_request_license_calculation_hardcopy WHERE CalculationMonth = @p0", New Date(2026, month, 1)).Rows(0)(0), Byte())
         Return Text.Encoding.GetEncoding("ISO-8859-1").GetString(pdf)
     End Function
+
+    ''' <summary>The months from June 2026 to the last complete month.</summary>
+    Private Shared ReadOnly Months As Integer = Today.Year * 12 + Today.Month - (2026 * 12 + 6)
 
     Private Function Calculate() As String
         Const url As String = "editor/licensing/licenseCalculation.aspx"
@@ -55,7 +58,7 @@ Public Class LicenseCalculationTests
     <Fact>
     Public Sub MonthlyCalculationAppliesDaysUpdatesAndCancellations()
         Dim page As String = Calculate()
-        Assert.Equal(6, Regex.Matches(page, "\?pdf=").Count)
+        Assert.Equal(Months, Regex.Matches(page, "\?pdf=").Count)
         Assert.Matches("I1 K1 10 \S*3\.000 15 \S*15\.000", PdfText(6))
         Assert.Matches("I1 K1 10 \S*3\.000 30 \S*30\.000", PdfText(7))
         Assert.Matches("I1 K1 10 \S*3\.000 30 \S*30\.000", PdfText(8))
@@ -71,7 +74,7 @@ Public Class LicenseCalculationTests
         pHost.Sql("UPDATE licensing_prices SET CalculationStart = '2026-07-01'")
         Dim page As String = Calculate()
         Assert.Contains("Could not generate calculation for month: 06/2026. No pricing found this month.", page)
-        Assert.Equal(5, Regex.Matches(page, "\?pdf=").Count)
+        Assert.Equal(Months - 1, Regex.Matches(page, "\?pdf=").Count)
     End Sub
 
     <Fact>

@@ -7,7 +7,6 @@ Namespace AutoprovLibs.v2
         ''' <summary>A row of the schemes table.</summary>
         Public Class Scheme
             Public GUID As String = ""
-            Public Description As String = ""
             Public pollTimer As Integer
             Public brandId As Integer
             Public isBrand As Boolean
@@ -36,7 +35,6 @@ Namespace AutoprovLibs.v2
                 If dt.Rows.Count = 0 Then Return s
                 Dim r As DataRow = dt.Rows(0)
                 s.GUID = CStr(r("GUID"))
-                s.Description = CStr(r("Description"))
                 s.pollTimer = CInt(r("pollTimer"))
                 s.brandId = CInt(r("brandId"))
                 s.isBrand = CBool(r("isBrand"))
