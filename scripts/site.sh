@@ -10,14 +10,16 @@ mkdir -p "$SITE/bin"
 mkdir -p "$SITE/temp_dev" && cp "$ROOT"/008_tempdev/src/temp_dev/*.aspx "$SITE/temp_dev/"
 cp "$ROOT"/.run/build/*.dll "$SITE/bin/"
 # The script libraries from their npm packages (package.json), at the paths that the pages use.
-[ -d "$ROOT/node_modules/kendo-ui-core" ] || (cd "$ROOT" && npm install --no-audit --no-fund >"$ROOT/.run/npm.log" 2>&1) || { cat "$ROOT/.run/npm.log"; exit 1; }
+[ -d "$ROOT/node_modules/@progress/kendo-theme-default" ] || (cd "$ROOT" && npm install --no-audit --no-fund >"$ROOT/.run/npm.log" 2>&1) || { cat "$ROOT/.run/npm.log"; exit 1; }
 M="$ROOT/node_modules"; mkdir -p "$SITE/js"
 cp "$M/jquery/dist/jquery.min.js" "$SITE/js/jquery.js"
 cp "$M/jquery-migrate/dist/jquery-migrate.min.js" "$SITE/js/jquery-migrate.js"
 cp "$M/jquery-ui-dist/jquery-ui.min.js" "$SITE/js/jquery-ui.js"
 cp "$M/jquery-ui-dist/jquery-ui.min.css" "$SITE/js/jquery-ui.css"
+cp -r "$M/jquery-ui-dist/images" "$SITE/js/"
 cp "$M/tablednd/dist/jquery.tablednd.min.js" "$SITE/js/jquery.tablednd.js"
-cp "$M/kendo-ui-core/umd/kendo.ui.core.min.js" "$SITE/js/kendo.all.min.js"
+cp "$M/@progress/kendo-ui/umd/kendo.all.min.js" "$SITE/js/kendo.all.min.js"
+mkdir -p "$SITE/skins/kendo" && cp "$M/@progress/kendo-theme-default/dist/all.css" "$SITE/skins/kendo/kendo.common.min.css"
 R="$M/jqrangeslider"; mkdir -p "$SITE/js/jQRangeSliders"
 cat "$R"/jQRangeSliderMouseTouch.js "$R"/jQRangeSliderDraggable.js "$R"/jQRangeSlider.js "$R"/jQRangeSliderHandle.js "$R"/jQRangeSliderBar.js \
     "$R"/jQRangeSliderLabel.js "$R"/jQDateRangeSlider.js "$R"/jQDateRangeSliderHandle.js "$R"/jQEditRangeSlider.js "$R"/jQEditRangeSliderLabel.js >"$SITE/js/jQAllRangeSliders-min.js"

@@ -123,7 +123,7 @@ Public Class LicenseCalculationTests
         pHost.Sql("INSERT INTO licensekeys (GUID, SchemeGUID, LicenseKey, LicenseCounter, LicenseDate) VALUES ('q1', 'sc1', 'A', 2, '2026-11-02 10:00'), ('q2', 'sc1', 'B', 3, '2026-11-02 12:00'), ('q3', 'sc9', 'C', 1, '2026-11-02')")
         Assert.Matches("<option value=""sc1"">\s*Phones\s*</option>", pBrowser.Get("editor/licensing/licenseStats.aspx").Text)
         Assert.Equal("[{""SchemeGUID"":""sc1"",""LicenseDay"":""2026-11-02"",""LicenseCounter"":5}]",
-                     pBrowser.Get("handlers/licensing/licenseStats.ashx?schemes=sc1&date_start=2026-11-1&date_end=2026-11-30").Text)
+                     pBrowser.Get("handlers/licensing/licenseStats.ashx?schemes=sc1&date_start=2026-11-1&date_end=2026-11-2").Text)
     End Sub
 
 End Class

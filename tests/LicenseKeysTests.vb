@@ -77,6 +77,10 @@ Public Class LicenseKeysTests
         page = pBrowser.Post(Url, New Dictionary(Of String, String) From {{"__EVENTTARGET", pager}}).Text
         Assert.Contains("AAAA-BBBB-CCCC", page)
         Assert.Equal(2, Regex.Matches(page, "<tr id=""ctl00_cph_01_rGrid_ctl00_i\d+""").Count)
+        Dim filter As New Dictionary(Of String, String) From {{"ctl00$cph_01$tBox_FilterCustomerNumber", "C-1"}, {"ctl00$cph_01$btn_FilterSet.x", "1"}, {"ctl00$cph_01$btn_FilterSet.y", "1"}}
+        Dim activate As String = Button(pBrowser.Post(Url, filter).Text, "ctl00_i0", "ico16_true.png")
+        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$tBox_FilterCustomerNumber", "C-1"}, {activate & ".x", "1"}, {activate & ".y", "1"}})
+        Assert.Equal(0, CInt(Value("SELECT IsActive FROM licensekeys WHERE GUID = 'k1'")))
     End Sub
 
     <Fact>
@@ -94,9 +98,23 @@ Public Class LicenseKeysTests
 
     <Fact>
     Public Sub ValidUntilIsSetFromTheCalendar()
+        Const calendar As String = "ctl00$cph_01$rCal_ValidUntil"
         pBrowser.Get(Url)
-        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k2"}, {"ctl00$cph_01$rCal_ValidUntil", "2027-06-30"}})
+        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k2"}, {calendar, "2027-06-30"}})
         Assert.Equal(New Date(2027, 6, 30, 23, 59, 59), CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k2'")))
+        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k1"}, {calendar, "2027-06-30"}, {"__EVENTTARGET", calendar}})
+        Assert.Equal(New Date(2027, 6, 30, 23, 59, 59), CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k1'")))
+        Assert.Equal(200, pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k1"}, {calendar, "31.02.2035"}, {"__EVENTTARGET", calendar}}).Status)
+        Assert.Equal(New Date(2027, 6, 30, 23, 59, 59), CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k1'")))
+    End Sub
+
+    <Fact>
+    Public Sub ExpandedKeyStaysExpandedOverAPostback()
+        pBrowser.Get(Url)
+        Dim page As String = pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$rGrid$expanded", ";1;"}, {"ctl00$cph_01$btn_FilterSet.x", "1"}, {"ctl00$cph_01$btn_FilterSet.y", "1"}}).Text
+        Assert.Contains("hid_gridExpands"" value=""k1;""", page)
+        Assert.Contains("<tr id=""ctl00_cph_01_rGrid_ctl00_n1"">", page)
+        Assert.Contains("<tr id=""ctl00_cph_01_rGrid_ctl00_n0"" style=""display:none;"">", page)
     End Sub
 
     <Fact>
@@ -109,7 +127,7 @@ Public Class LicenseKeysTests
             {"ctl00$cph_01$tbox_params", "a=1"}, {"ctl00$cph_01$btn_save.x", "1"}, {"ctl00$cph_01$btn_save.y", "1"}}
         Assert.Contains("The licence date is no date", pBrowser.Post(keyUrl, save).Text)
         Assert.Equal(3, CInt(Value("SELECT LicenseCounter FROM licensekeys WHERE GUID = 'k1'")))
-        save("ctl00$cph_01$tbox_licenseDate") = "01.02.2026"
+        save("ctl00$cph_01$tbox_licenseDate") = "01.02.26"
         Assert.Contains("Saved", pBrowser.Post(keyUrl, save).Text)
         Assert.Equal(5, CInt(Value("SELECT LicenseCounter FROM licensekeys WHERE GUID = 'k1'")))
         Assert.Equal(New Date(2026, 2, 1), CDate(Value("SELECT LicenseDate FROM licensekeys WHERE GUID = 'k1'")))

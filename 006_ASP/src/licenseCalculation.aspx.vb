@@ -141,8 +141,8 @@ Partial Class editor_licensing_licenseCalculationBIS
         Dim dtNow As Date = Today
 
         sb.Append(CRLF & "function doCalculation(){")
-        sb.AppendFormat(CRLF & "  var cid = $('#{0}').val(), cdesc = $('#{0}').html();", Me.dd_customers.ClientID)
-        sb.AppendFormat(CRLF & "  var sid = $('#{0}').val(), sdesc = $('#{0}').html();", Me.dd_schemes.ClientID)
+        sb.AppendFormat(CRLF & "  var cid = $('#{0}').val(), cdesc = $('#{0} option:selected').text();", Me.dd_customers.ClientID)
+        sb.AppendFormat(CRLF & "  var sid = $('#{0}').val(), sdesc = $('#{0} option:selected').text();", Me.dd_schemes.ClientID)
 
         sb.Append(CRLF & "    var firstDate=null;")
         ' The SQL groups by customer and scheme, so at most one entry matches.
@@ -242,6 +242,7 @@ Partial Class editor_licensing_licenseCalculationBIS
 
         # Region "error, success"
 
+        sb.Append("arrHardCopies.length = 0;")
         sb.Append("if (data) {")
         sb.Append("  for (var i=0; i<data.length; i++) arrHardCopies.push({ y:data[i].Year, m:data[i].Month, guid:data[i].GUID })")
         sb.Append("}")

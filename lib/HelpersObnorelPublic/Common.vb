@@ -27,12 +27,12 @@ Namespace HelpersObnorelPublic
         End Function
 
         ''' <summary>
-        ''' A date from its text: yyyy-MM-dd (with the time) or dd.MM.yyyy; 1899-12-31 where the text is
+        ''' A date from its text: yyyy-MM-dd (with the time, or as yyyy-M-d), dd.MM.yyyy or dd.MM.yy; 1899-12-31 where the text is
         ''' no date.
         ''' </summary>
         Public Shared Function StringToDate(ByVal text As String) As Date
             Dim d As Date
-            If Date.TryParseExact(If(text, "").Trim, New String() {"yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd", "dd.MM.yyyy", "d.M.yyyy", "dd.MM.yyyy HH:mm:ss"},
+            If Date.TryParseExact(If(text, "").Trim, New String() {"yyyy-MM-dd HH:mm:ss", "yyyy-M-d", "dd.MM.yyyy", "d.M.yyyy", "dd.MM.yyyy HH:mm:ss", "d.M.yy"},
                                   Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
             Return New Date(1899, 12, 31)
         End Function

@@ -18,9 +18,16 @@ Namespace HelpersObnorelPublic.Notification
 
         ''' <summary>Registers the page's function akDialogShow(html, autoClose, seconds).</summary>
         Public Shared Sub InitDialogBox()
+            RegisterJQueryUI()
             Scripts.RegisterClientScriptBlock("function akDialogShow(html, autoClose, seconds){" &
                 "var d=$('<div></div>').appendTo('body').html(html).dialog({modal:true,buttons:{OK:function(){$(this).dialog('close');}}});" &
                 "if(autoClose&&seconds>0)setTimeout(function(){d.dialog('close');},seconds*1000);}", "akDialogShow")
+        End Sub
+
+        ''' <summary>The jQuery UI script and style that the dialogs use, also on a page that loads only jQuery.</summary>
+        Friend Shared Sub RegisterJQueryUI()
+            Scripts.RegisterFileHeader(Scripts.CurrentPage, "~/js/jquery-ui.js", "jquery-ui")
+            Styles.RegisterStyleFile(Scripts.CurrentPage, "~/js/jquery-ui.css", "jquery-ui-css")
         End Sub
 
         ''' <summary>Shows the message (HTML) when the page has loaded; with autoClose it closes after the seconds.</summary>
@@ -37,6 +44,7 @@ Namespace HelpersObnorelPublic.Notification
 
         ''' <summary>Registers the page's function akLoadingShow(text, seconds).</summary>
         Public Shared Sub InitLoadingBox()
+            DialogBox.RegisterJQueryUI()
             Scripts.RegisterClientScriptBlock("function akLoadingShow(text, seconds){" &
                 "var d=$('<div></div>').appendTo('body').text(text).dialog({modal:true});" &
                 "if(seconds>0)setTimeout(function(){d.dialog('close');},seconds*1000);}", "akLoadingShow")

@@ -86,7 +86,7 @@ Namespace Telerik.Web.UI
             MyBase.OnPreRender(e)
             Page.ClientScript.RegisterClientScriptBlock(GetType(RadWindowManager), "shim",
                 "function GetRadWindowManager(){return {GetWindows:function(){return [{w:null,u:'',set_width:function(){},set_height:function(){},setUrl:function(u){this.u=u;}," &
-                "set_title:function(){},show:function(){this.w=window.open(this.u);},center:function(){},moveTo:function(){},getWindowBounds:function(){return {x:0,y:0};}}];}};}" &
+                "set_title:function(){},show:function(){this.w=window.open(this.u);if(this.w)this.w.radWindow=this;},center:function(){},moveTo:function(){},getWindowBounds:function(){return {x:0,y:0};}}];}};}" &
                 "function radopen(u){return window.open(u);}function radalert(t){alert(t);}", True)
         End Sub
 
@@ -216,9 +216,14 @@ Namespace Telerik.Web.UI
             RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs)
         End Sub
 
+        ''' <summary>The client object that $find gives: get_value and findItemByValue (items with get_value and get_text).</summary>
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
             Page.RegisterRequiresPostBack(Me)
+            Page.ClientScript.RegisterStartupScript(GetType(RadComboBox), ClientID, String.Format(
+                "Sys.Application.addComponent({{get_id:function(){{return '{0}';}},get_value:function(){{return $('#{0}').val();}}," &
+                "findItemByValue:function(v){{var o=$('#{0} option').filter(function(){{return this.value==v;}})[0];" &
+                "return o?{{get_value:function(){{return o.value;}},get_text:function(){{return o.text;}}}}:null;}}}});", ClientID), True)
         End Sub
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
@@ -229,6 +234,8 @@ Namespace Telerik.Web.UI
         Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)
             If AutoPostBack Then writer.AddAttribute(HtmlTextWriterAttribute.Onchange, Page.ClientScript.GetPostBackEventReference(Me, ""))
+            If OnClientSelectedIndexChanging > "" AndAlso Not AutoPostBack Then writer.AddAttribute(HtmlTextWriterAttribute.Onchange,
+                String.Format("var c=$find(this.id),v=this.value;{0}(c,{{get_item:function(){{return c.findItemByValue(v);}}}});", OnClientSelectedIndexChanging))
             MyBase.AddAttributesToRender(writer)
         End Sub
 
@@ -291,7 +298,7 @@ Namespace Telerik.Web.UI
             End Set
         End Property
 
-        Public Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
+        Public Overridable Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
             Dim v As String = postCollection(postDataKey)
             Dim d As Date
             If v Is Nothing Then Return False
@@ -311,12 +318,24 @@ Namespace Telerik.Web.UI
             Page.RegisterRequiresPostBack(Me)
         End Sub
 
+        Protected Overridable ReadOnly Property InputType As String
+            Get
+                Return "text"
+            End Get
+        End Property
+
+        Protected Overridable ReadOnly Property ClientOnChange As String
+            Get
+                Return If(AutoPostBack, Page.ClientScript.GetPostBackEventReference(Me, ""), "")
+            End Get
+        End Property
+
         Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
-            writer.AddAttribute(HtmlTextWriterAttribute.Type, "text")
+            writer.AddAttribute(HtmlTextWriterAttribute.Type, InputType)
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)
             writer.AddAttribute("placeholder", ValueFormat)
             If SelectedDate.HasValue Then writer.AddAttribute(HtmlTextWriterAttribute.Value, SelectedDate.Value.ToString(ValueFormat, CultureInfo.InvariantCulture))
-            If AutoPostBack Then writer.AddAttribute(HtmlTextWriterAttribute.Onchange, Page.ClientScript.GetPostBackEventReference(Me, ""))
+            If ClientOnChange > "" Then writer.AddAttribute(HtmlTextWriterAttribute.Onchange, ClientOnChange)
             MyBase.AddAttributesToRender(writer)
         End Sub
     End Class
@@ -341,9 +360,37 @@ Namespace Telerik.Web.UI
             End Get
         End Property
 
+        Protected Overrides ReadOnly Property InputType As String
+            Get
+                Return "date"
+            End Get
+        End Property
+
+        ''' <summary>A chosen date calls the OnDateClick handler, then posts back where the client object's autoPostBack is set.</summary>
+        Protected Overrides ReadOnly Property ClientOnChange As String
+            Get
+                Return String.Format("var c=$find(this.id);{0}if(c._a){1}", If(ClientEvents.OnDateClick > "", ClientEvents.OnDateClick & "(c,{});", ""), Page.ClientScript.GetPostBackEventReference(Me, ""))
+            End Get
+        End Property
+
+        ''' <summary>The client object that $find gives: set_autoPostBack and selectDates([[year, month, day]]).</summary>
+        Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+            MyBase.OnPreRender(e)
+            Page.ClientScript.RegisterStartupScript(GetType(RadCalendar), ClientID, String.Format(
+                "Sys.Application.addComponent({{_a:{1},get_id:function(){{return '{0}';}},set_autoPostBack:function(b){{this._a=b;}}," &
+                "selectDates:function(d){{var t=new Date(d[0][0],d[0][1]-1,d[0][2]);$('#{0}').val(t.getFullYear()+'-'+('0'+(t.getMonth()+1)).slice(-2)+'-'+('0'+t.getDate()).slice(-2));}}}});", ClientID, AutoPostBack.ToString.ToLower), True)
+        End Sub
+
+        ''' <summary>A date that the calendar itself posted back is a new selection, also where it was the last one.</summary>
+        Public Overrides Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean
+            Return MyBase.LoadPostData(postDataKey, postCollection) OrElse (SelectedDate.HasValue AndAlso postCollection("__EVENTTARGET") = UniqueID)
+        End Function
+
+        ''' <summary>SelectionChanged is raised only with a date, as the real calendar does.</summary>
         Public Overrides Sub RaisePostDataChangedEvent()
+            If Not SelectedDate.HasValue Then Exit Sub
             Dim e As New Calendar.SelectedDatesEventArgs
-            If SelectedDate.HasValue Then e.SelectedDates.Add(New RadDate(SelectedDate.Value))
+            e.SelectedDates.Add(New RadDate(SelectedDate.Value))
             RaiseEvent SelectionChanged(Me, e)
         End Sub
     End Class

@@ -228,13 +228,9 @@ Namespace Telerik.Web.UI
             DataKeyValues.Clear()
             Dim rows As List(Of Object) = SourceRows()
             If Paged Then
-                If AllowCustomPaging Then
-                    pTotal = VirtualItemCount
-                Else
-                    pTotal = rows.Count
-                    If CurrentPageIndex >= PageCount Then CurrentPageIndex = PageCount - 1
-                    rows = rows.Skip(CurrentPageIndex * PageSize).Take(PageSize).ToList
-                End If
+                pTotal = If(AllowCustomPaging, VirtualItemCount, rows.Count)
+                If CurrentPageIndex >= PageCount Then CurrentPageIndex = PageCount - 1
+                If Not AllowCustomPaging Then rows = rows.Skip(CurrentPageIndex * PageSize).Take(PageSize).ToList
             Else
                 pTotal = rows.Count
             End If
@@ -293,7 +289,8 @@ Namespace Telerik.Web.UI
         Private Sub AddExpandCell(ByVal item As GridItem, ByVal isData As Boolean)
             If Not HasDetailTables Then Exit Sub
             Dim cell As New TableCell
-            If isData Then cell.Text = "<a href=""#"" onclick=""var r=this.parentNode.parentNode.nextSibling;while(r&&r.nodeType!=1)r=r.nextSibling;if(r)r.style.display=r.style.display=='none'?'':'none';return false;"">+</a>"
+            If isData Then cell.Text = "<a href=""#"" onclick=""var r=this.parentNode.parentNode.nextSibling;while(r&&r.nodeType!=1)r=r.nextSibling;if(r)r.style.display=r.style.display=='none'?'':'none';" &
+                If(IsMaster, String.Format("var f=document.getElementById('{0}_expanded');f.value=r.style.display==''?f.value+'{1};':f.value.replace(';{1};',';');", OwnerGrid.ClientID, item.ItemIndex), "") & "return false;"">+</a>"
             item.Cells.Add(cell)
         End Sub
 

@@ -170,15 +170,25 @@ Namespace Telerik.Web.UI
         ''' <summary>The indexes of the edited rows of the master table, kept from one request to the next.</summary>
         Public ReadOnly Property EditIndexes As New GridIndexCollection
 
+        ''' <summary>The edited rows and the master table's key values are kept from one request to the next.</summary>
         Protected Overrides Function SaveViewState() As Object
             ViewState("EditIndexes") = EditIndexes.ToArray
+            ViewState("DataKeys") = MasterTableView.DataKeyValues.Cast(Of Object).ToArray
             Return MyBase.SaveViewState()
         End Function
 
+        ''' <summary>On a postback the master table's rows are there again before the page loads, expanded as the user left them.</summary>
         Protected Overrides Sub LoadViewState(ByVal savedState As Object)
             MyBase.LoadViewState(savedState)
             EditIndexes.Clear()
             If ViewState("EditIndexes") IsNot Nothing Then EditIndexes.AddRange(CType(ViewState("EditIndexes"), Integer()))
+            Dim keys() As Object = CType(ViewState("DataKeys"), Object())
+            If keys Is Nothing Then Exit Sub
+            Dim expanded() As String = Split(If(Page.Request.Form(UniqueID & "$expanded"), ""), ";")
+            For i As Integer = 0 To keys.Length - 1
+                MasterTableView.DataKeyValues.Add(CType(keys(i), Hashtable))
+                MasterTableView.Items.Add(New GridDataItem(MasterTableView, i) With {.Expanded = expanded.Contains(CStr(i))})
+            Next
         End Sub
 
         Protected Overrides Sub CreateChildControls()
@@ -315,6 +325,13 @@ Namespace Telerik.Web.UI
         Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
             MyBase.AddAttributesToRender(writer)
             writer.AddAttribute(HtmlTextWriterAttribute.Class, "RadGrid RadGrid_" & Skin)
+        End Sub
+
+        ''' <summary>The rows, and the indexes of the expanded master rows (";1;3;") that post back.</summary>
+        Protected Overrides Sub RenderContents(ByVal writer As HtmlTextWriter)
+            MyBase.RenderContents(writer)
+            writer.Write("<input type=""hidden"" id=""{0}_expanded"" name=""{1}$expanded"" value=""{2}"" />", ClientID, UniqueID,
+                         String.Concat(MasterTableView.Items.Where(Function(i) i.Expanded).Select(Function(i) ";" & i.ItemIndex)) & ";")
         End Sub
 
     End Class

@@ -13,4 +13,14 @@ Public Class editor_builder_mp_popup
     Protected WithEvents hid_update As HiddenField
     Protected WithEvents cph_01 As ContentPlaceHolder
 
+    ''' <summary>The client functions that the pages' scripts call: radWin_Open, akDialogShow, String.format and showInfobox(text, type, milliseconds).</summary>
+    Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        HelpersLanbeVia.RadWindow.SetOpenWindowScript()
+        HelpersObnorelPublic.Notification.DialogBox.InitDialogBox()
+        HelpersObnorelPublic.Scripts.RegisterClientScriptBlock(
+            "String.prototype.format=function(){var a=arguments;return this.replace(/\{(\d+)\}/g,function(m,i){return a[i]===undefined?m:a[i];});};" &
+            "function showInfobox(text,type,milliseconds){var b=$('<div></div>').text(text).css({position:'fixed',top:10,right:10,padding:8,zIndex:10000," &
+            "background:type==1?'#f8d7da':'#d4edda',border:'solid 1px gray'}).appendTo('body');setTimeout(function(){b.remove();},milliseconds||5000);}", "js_master")
+    End Sub
+
 End Class

@@ -13,6 +13,6 @@
         <asp:ImageButton ID="btn_FilterSet" runat="server" /> <asp:ImageButton ID="btn_FilterClear" runat="server" />
     </div>
     <div id="div_stats" runat="server">Statistics</div>
-    <div id="div_datePicker" runat="server"><telerik:RadCalendar ID="rCal_ValidUntil" runat="server" /></div>
+    <div id="div_datePicker" runat="server" style="display:none"><telerik:RadCalendar ID="rCal_ValidUntil" runat="server" /></div>
     <telerik:RadGrid ID="rGrid" runat="server" />
 </asp:Content>
