@@ -67,9 +67,10 @@ Public Class SchemesTests
         Dim prefix As String = "ctl00$cph_01$rGrid$ctl00$ins$"
         Assert.Contains(prefix & "TB_Description", form)
         Dim insert As String = Regex.Match(form, "name=""(" & Regex.Escape(prefix) & "[^""]+)"" value=""Insert""").Groups(1).Value
-        Dim fields As New Dictionary(Of String, String) From {{prefix & "TB_Description", ""}, {prefix & "TB_pollTimer", "30"}, {prefix & "TB_pollIndex", "1"}, {prefix & "TB_maxLicences", "x"}, {insert, "Insert"}}
+        Dim fields As New Dictionary(Of String, String) From {{prefix & "TB_Description", ""}, {prefix & "TB_pollTimer", ""}, {prefix & "TB_pollIndex", ""}, {prefix & "TB_maxLicences", "x"}, {insert, "Insert"}}
         Dim answer As String = pBrowser.Post(Url, fields).Text
         Assert.Contains("The description is empty.\u003cbr\u003eInvalid max. licences", answer)
+        fields(prefix & "TB_pollTimer") = "30"
         fields(prefix & "TB_Description") = "Alpha"
         fields(prefix & "TB_maxLicences") = "7"
         Assert.Contains("The description exists already.", pBrowser.Post(Url, fields).Text)
@@ -84,12 +85,42 @@ Public Class SchemesTests
     End Sub
 
     <Fact>
-    Public Sub DuplicateCopiesTheSchemeWithItsParameters()
+    Public Sub UpdateLeftAloneKeepsValidUntilAndThePollFlag()
+        pHost.Sql("UPDATE schemes SET validUntil = '2030-05-01', disablePoll = 0 WHERE GUID = 'sa'")
+        pHost.SetApplication("AppVarName_License", New HelpersAutoprov.XLicense.Lic With {.customerGUID = "customer", .allowDisablePolling = True})
+        Try
+            pBrowser.Get(Url)
+            Dim form As String = FireCommand("Edit;0").Text
+            Dim fields As New Dictionary(Of String, String)
+            For Each input As Match In Regex.Matches(form, "<input[^>]*name=""(ctl00\$cph_01\$rGrid\$ctl00\$e0\$[^""]+)""[^>]*>")
+                Dim v As Match = Regex.Match(input.Value, "value=""([^""]*)""")
+                If input.Value.Contains("type=""text""") OrElse input.Value.Contains("value=""Update""") Then fields(input.Groups(1).Value) = Web.HttpUtility.HtmlDecode(v.Groups(1).Value)
+                If input.Value.Contains("checked=""checked""") Then fields(input.Groups(1).Value) = "on"
+            Next
+            Assert.Contains("Data saved", pBrowser.Post(Url, fields).Text)
+            Assert.Equal(New Date(2030, 5, 1), CDate(Value("SELECT validUntil FROM schemes WHERE GUID = 'sa'")))
+            Assert.Equal(0, CInt(Value("SELECT disablePoll FROM schemes WHERE GUID = 'sa'")))
+        Finally
+            pHost.SetApplication("AppVarName_License", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateCopiesTheSchemeWithItsParametersGroupsAndAccounts()
+        pHost.Sql("DELETE FROM `groups`")
+        pHost.Sql("DELETE FROM accounts")
+        pHost.Sql("INSERT INTO `groups` (GUID, SchemeGUID, Name) VALUES ('g1', 'sa', 'Sales')")
+        pHost.Sql("INSERT INTO accounts (GUID, SchemeGUID, GroupGUID, Name) VALUES ('a1', 'sa', 'g1', 'Ann')")
         pBrowser.Get(Url)
-        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_ExportSchemeGUID", "sa"}, {"ctl00$cph_01$rad_DuplicateScheme", "1"},
+        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_ExportSchemeGUID", "sa"}, {"ctl00$cph_01$rad_DuplicateScheme", "3"},
                                                                   {"ctl00$cph_01$btn_DuplicateScheme.x", "1"}, {"ctl00$cph_01$btn_DuplicateScheme.y", "1"}})
         Dim copy As String = CStr(Value("SELECT GUID FROM schemes WHERE Description = 'Alpha (copy)'"))
         Assert.Equal("alpha", Value("SELECT ParamValue FROM params WHERE SchemeGUID = '" & copy & "'"))
+        Dim copiedGroup As Object = Value("SELECT GUID FROM `groups` WHERE SchemeGUID = '" & copy & "'")
+        Dim copiedAccountsGroup As Object = Value("SELECT GroupGUID FROM accounts WHERE SchemeGUID = '" & copy & "'")
+        pHost.Sql("DELETE FROM `groups`")
+        pHost.Sql("DELETE FROM accounts")
+        Assert.Equal(copiedGroup, copiedAccountsGroup)
     End Sub
 
     <Fact>

@@ -555,6 +555,9 @@ Partial Class editor_phone_params_schemes
             Else
                 rGridItemDataBoundBis(CType(e.Item, GridDataItem))
             End If
+        ElseIf TypeOf e.Item Is GridEditFormItem AndAlso CType(e.Item, GridEditFormItem)(_i_DisablePoll) IsNot Nothing Then
+            Dim chk As CheckBox = CType(CType(e.Item, GridEditFormItem)(_i_DisablePoll).Controls(0), CheckBox)
+            chk.Checked = Not chk.Checked
         End If
     End Sub
 
@@ -816,7 +819,7 @@ Partial Class editor_phone_params_schemes
 
         Try
             Dim rDate As New RadCalendar
-            rDate.SelectedDate = CDate(Request.Form(gItem.UniqueID + "$tBox_validUntil"))
+            rDate.SelectedDate = CDate(Request.Form(gItem.UniqueID + "$TB_" + _i_validUntil))
             pTempDate = rDate.SelectedDate
         Catch
         End Try

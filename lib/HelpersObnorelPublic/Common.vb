@@ -10,15 +10,9 @@ Namespace HelpersObnorelPublic
             Return value.ToString(If(withTime, "dd.MM.yyyy HH:mm:ss", "dd.MM.yyyy"))
         End Function
 
-        ''' <summary>A size in bytes as B, KB or MB; with the unit's name where asked.</summary>
-        Public Shared Function GetFileSize(ByVal bytes As Long, ByVal withUnit As Boolean) As String
-            Dim units() As String = {"B", "KB", "MB", "GB"}
-            Dim size As Double = bytes, u As Integer = 0
-            Do While size >= 1024 AndAlso u < units.Length - 1
-                size /= 1024
-                u += 1
-            Loop
-            Return size.ToString(If(u = 0, "0", "0.0"), Globalization.CultureInfo.InvariantCulture) & If(withUnit, " " & units(u), "")
+        ''' <summary>A size in bytes as its number of bytes; grouped in thousands (1,434) where asked.</summary>
+        Public Shared Function GetFileSize(ByVal bytes As Long, ByVal grouped As Boolean) As String
+            Return bytes.ToString(If(grouped, "#,0", "0"), Globalization.CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>A date as MySQL writes it: yyyy-MM-dd, with the time HH:mm:ss.</summary>

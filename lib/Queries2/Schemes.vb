@@ -77,7 +77,7 @@ Namespace Queries2
                 "Description = @p1, active = @p2, isBrand = @p3, phoneId = @p4, disablePoll = @p5, pollTimer = @p6, priorPoll = @p7, pollIndex = @p8, brandId = @p9, " &
                 "SetupTemplate = @p10, ACSActive = @p11, ACSServer = @p12, maxLicences = @p13, validUntil = @p14, forceDisplayName = @p15, forceUsername = @p16, " &
                 "forceAuthUsername = @p17, forcePassword = @p18, fetchUrlSequence = @p19, reloadPoll = @p20, Deleted = @p21",
-                guid, description, active, isBrand, phoneId, disablePoll, pollTimer, priorPoll, pollIndex, brandId, setupTemplate, acsActive, acsServer,
+                guid, description, active, isBrand, phoneId, disablePoll, pollTimer, priorPoll, pollIndex, brandId, If(setupTemplate, ""), acsActive, If(acsServer, ""),
                 maxLicences, validUntil, forceDisplayName, forceUsername, forceAuthUsername, forcePassword, CInt(sequence), reloadPoll, deleted) > 0
         End Function
 
@@ -95,11 +95,14 @@ Namespace Queries2
             Dim copies As New List(Of String) From {"params"}
             If withGroups Then copies.Add("groups")
             If withAccounts Then copies.Add("accounts")
+            Dim copied As New Dictionary(Of String, String)
             For Each t As String In copies
                 Dim rows As DataTable = SQL2.GetDataTable(String.Format("SELECT * FROM {0} WHERE SchemeGUID = @p0", t), schemeGUID)
                 For Each r As DataRow In rows.Rows
-                    r("GUID") = HelpersObnorelPublic.Common.NewGUID(32)
+                    copied(CStr(r("GUID"))) = HelpersObnorelPublic.Common.NewGUID(32)
+                    r("GUID") = copied(CStr(r("GUID")))
                     r("SchemeGUID") = newGUID
+                    If t = "accounts" AndAlso copied.ContainsKey(CStr(r("GroupGUID"))) Then r("GroupGUID") = copied(CStr(r("GroupGUID")))
                 Next
                 SQL2.InsertRows(t, rows)
             Next

@@ -151,11 +151,11 @@ Namespace Telerik.Web.UI
         End Property
         Private pTotal As Integer
 
-        ''' <summary>The edited values of a row, by the data field of each edited column.</summary>
+        ''' <summary>The edited values of a row, by the data field of each edited column; an empty text box gives no value.</summary>
         Public Sub ExtractValuesFromItem(ByVal values As IDictionary, ByVal editedItem As GridEditableItem)
             For Each c As GridColumn In Columns
                 Dim ed As GridColumnEditorBase = editedItem.EditManager.GetColumnEditor(c.UniqueName)
-                If ed IsNot Nothing Then values(c.ValueField) = ed.Value
+                If ed IsNot Nothing Then values(c.ValueField) = If(TypeOf ed Is GridTextBoxColumnEditor AndAlso "".Equals(ed.Value), Nothing, ed.Value)
             Next
         End Sub
 

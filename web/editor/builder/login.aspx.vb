@@ -20,6 +20,9 @@ Public Class editor_builder_login
         Dim vars As New SessionVars
         vars.agent = New HelpersObnorelPublic.Structures.Agent(CStr(r("GUID")), CType(r("AgentType"), HelpersObnorelPublic.Enums.AgentType), txt_Username.Text, "", CStr(r("Firstname")), CStr(r("Lastname")), "", Now)
         vars.agent.Schemes.AddRange(CStr(r("Schemes")).Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries))
+        Dim softwareFolderPath As String = "", softwareTemplatesFolderPath As String = "", config(5) As Integer
+        HelpersAutoprov.Config.GetAppConfiguration(softwareFolderPath, softwareTemplatesFolderPath, config(0), config(1), config(2), config(3), config(4), config(5))
+        vars.sys_softwareFolderPath = softwareFolderPath
         Session("SessionVariables") = vars
         Dim lic As HelpersAutoprov.XLicense.Lic = CType(Application("AppVarName_License"), HelpersAutoprov.XLicense.Lic)
         Session("Session_PrimaryServer") = If(lic.PrimaryServers.Find(Function(p) p.Enabled), New HelpersAutoprov.XLicense.LicPrimaryServer)
