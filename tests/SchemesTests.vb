@@ -116,6 +116,7 @@ Public Class SchemesTests
                                                                   {"ctl00$cph_01$btn_DuplicateScheme.x", "1"}, {"ctl00$cph_01$btn_DuplicateScheme.y", "1"}})
         Dim copy As String = CStr(Value("SELECT GUID FROM schemes WHERE Description = 'Alpha (copy)'"))
         Assert.Equal("alpha", Value("SELECT ParamValue FROM params WHERE SchemeGUID = '" & copy & "'"))
+        Assert.Equal(copy, Value("SELECT phoneId FROM schemes WHERE GUID = '" & copy & "'"))
         Dim copiedGroup As Object = Value("SELECT GUID FROM `groups` WHERE SchemeGUID = '" & copy & "'")
         Dim copiedAccountsGroup As Object = Value("SELECT GroupGUID FROM accounts WHERE SchemeGUID = '" & copy & "'")
         pHost.Sql("DELETE FROM `groups`")

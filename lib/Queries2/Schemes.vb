@@ -82,14 +82,15 @@ Namespace Queries2
         End Function
 
         ''' <summary>
-        ''' Copies a scheme with its parameters under a new GUID (newGUID), with its groups and
-        ''' accounts where asked; the copy's description ends with " (copy)".
+        ''' Copies a scheme with its parameters under a new GUID (newGUID, also its phone ID), with its groups and
+        ''' accounts (in the copied groups) where asked; the copy's description ends with " (copy)".
         ''' </summary>
         Public Shared Function duplicateScheme(ByVal schemeGUID As String, ByRef newGUID As String, ByVal withGroups As Boolean, ByVal withAccounts As Boolean) As Boolean
             Dim source As DataTable = SQL2.GetDataTable("SELECT * FROM schemes WHERE GUID = @p0", schemeGUID)
             If source.Rows.Count = 0 Then Return False
             newGUID = HelpersObnorelPublic.Common.NewGUID(32)
             source.Rows(0)("GUID") = newGUID
+            source.Rows(0)("phoneId") = newGUID
             source.Rows(0)("Description") = CStr(source.Rows(0)("Description")) & " (copy)"
             SQL2.InsertRows("schemes", source)
             Dim copies As New List(Of String) From {"params"}
