@@ -50,9 +50,9 @@ Public Class LicenseCalculationTests
 
     Private Function Calculate() As String
         Const url As String = "editor/licensing/licenseCalculation.aspx"
-        pBrowser.Get(url)
+        Assert.Contains("if(!checkInputs()) return false;", pBrowser.Get(url).Text)
         pBrowser.Post(url, New Dictionary(Of String, String) From {{"ctl00$cph_01$cmb_customers", "cu1"}})
-        Return pBrowser.Post(url, New Dictionary(Of String, String) From {{"ctl00$cph_01$cmb_customers", "cu1"}, {"ctl00$cph_01$cmb_schemes", "sc1"}, {"ctl00$cph_01$btn_get", "Calculate"}}).Text
+        Return pBrowser.Post(url, New Dictionary(Of String, String) From {{"ctl00$cph_01$cmb_customers", "cu1"}, {"ctl00$cph_01$cmb_schemes", "sc1"}, {"__EVENTTARGET", "ctl00$cph_01$btn_get"}}).Text
     End Function
 
     <Fact>

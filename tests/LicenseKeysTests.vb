@@ -100,8 +100,9 @@ Public Class LicenseKeysTests
     Public Sub ValidUntilIsSetFromTheCalendar()
         Const calendar As String = "ctl00$cph_01$rCal_ValidUntil"
         pBrowser.Get(Url)
-        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k2"}, {calendar, "2027-06-30"}})
-        Assert.Equal(New Date(2027, 6, 30, 23, 59, 59), CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k2'")))
+        Dim before As Date = CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k2'"))
+        pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k2"}, {calendar, "2027-06-30"}, {"ctl00$cph_01$btn_FilterSet.x", "1"}, {"ctl00$cph_01$btn_FilterSet.y", "1"}})
+        Assert.Equal(before, CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k2'")))
         pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k1"}, {calendar, "2027-06-30"}, {"__EVENTTARGET", calendar}})
         Assert.Equal(New Date(2027, 6, 30, 23, 59, 59), CDate(Value("SELECT ValidUntil FROM licensekeys WHERE GUID = 'k1'")))
         Assert.Equal(200, pBrowser.Post(Url, New Dictionary(Of String, String) From {{"ctl00$cph_01$hid_guid", "k1"}, {calendar, "31.02.2035"}, {"__EVENTTARGET", calendar}}).Status)
@@ -131,6 +132,9 @@ Public Class LicenseKeysTests
         Assert.Contains("Saved", pBrowser.Post(keyUrl, save).Text)
         Assert.Equal(5, CInt(Value("SELECT LicenseCounter FROM licensekeys WHERE GUID = 'k1'")))
         Assert.Equal(New Date(2026, 2, 1), CDate(Value("SELECT LicenseDate FROM licensekeys WHERE GUID = 'k1'")))
+        save("ctl00$cph_01$tbox_licenseDate") = "20.05.31"
+        Assert.Contains("Saved", pBrowser.Post(keyUrl, save).Text)
+        Assert.Equal(New Date(2031, 5, 20), CDate(Value("SELECT LicenseDate FROM licensekeys WHERE GUID = 'k1'")))
         Assert.Equal("a=1", Value("SELECT Params FROM licensingparams WHERE GUID = 'k1'"))
         page = pBrowser.Post(keyUrl, New Dictionary(Of String, String) From {{"ctl00$cph_01$btn_generateCode.x", "1"}, {"ctl00$cph_01$btn_generateCode.y", "1"}}).Text
         Assert.Contains("<span id=""ctl00_cph_01_val_licenseKey"" class=""valInputSimul""></span>", page)

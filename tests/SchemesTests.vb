@@ -46,6 +46,7 @@ Public Class SchemesTests
         Dim page As String = pBrowser.Get(Url).Text
         Assert.Contains(">Alpha<", page)
         Assert.Contains(">Bravo<", page)
+        Assert.DoesNotContain("01.01.0001", page)
         page = pBrowser.Get(Url & "?alphaIndex=B").Text
         Assert.DoesNotContain(">Alpha<", page)
         Assert.Contains(">Beta<", page)

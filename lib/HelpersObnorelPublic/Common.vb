@@ -5,8 +5,9 @@ Namespace HelpersObnorelPublic
 
     Public Class Common
 
-        ''' <summary>A date as the editor shows it: dd.MM.yyyy, with the time HH:mm:ss.</summary>
+        ''' <summary>A date as the editor shows it: dd.MM.yyyy, with the time HH:mm:ss; no date (Date.MinValue) as empty.</summary>
         Public Shared Function FormatDate(ByVal value As Date, ByVal withTime As Boolean) As String
+            If value = Date.MinValue Then Return ""
             Return value.ToString(If(withTime, "dd.MM.yyyy HH:mm:ss", "dd.MM.yyyy"))
         End Function
 
@@ -21,13 +22,15 @@ Namespace HelpersObnorelPublic
         End Function
 
         ''' <summary>
-        ''' A date from its text: yyyy-MM-dd (with the time, or as yyyy-M-d), dd.MM.yyyy or dd.MM.yy; 1899-12-31 where the text is
+        ''' A date from its text: yyyy-MM-dd (with the time, or as yyyy-M-d), dd.MM.yyyy or dd.MM.yy (as 20yy); 1899-12-31 where the text is
         ''' no date.
         ''' </summary>
         Public Shared Function StringToDate(ByVal text As String) As Date
             Dim d As Date
+            Dim culture As Globalization.CultureInfo = CType(Globalization.CultureInfo.InvariantCulture.Clone, Globalization.CultureInfo)
+            culture.DateTimeFormat.Calendar.TwoDigitYearMax = 2099
             If Date.TryParseExact(If(text, "").Trim, New String() {"yyyy-MM-dd HH:mm:ss", "yyyy-M-d", "dd.MM.yyyy", "d.M.yyyy", "dd.MM.yyyy HH:mm:ss", "d.M.yy"},
-                                  Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d
+                                  culture, Globalization.DateTimeStyles.None, d) Then Return d
             Return New Date(1899, 12, 31)
         End Function
 

@@ -86,8 +86,9 @@ Namespace Telerik.Web.UI
             MyBase.OnPreRender(e)
             Page.ClientScript.RegisterClientScriptBlock(GetType(RadWindowManager), "shim",
                 "function GetRadWindowManager(){return {GetWindows:function(){return [{w:null,u:'',set_width:function(){},set_height:function(){},setUrl:function(u){this.u=u;}," &
-                "set_title:function(){},show:function(){this.w=window.open(this.u);if(this.w)this.w.radWindow=this;},center:function(){},moveTo:function(){},getWindowBounds:function(){return {x:0,y:0};}}];}};}" &
-                "function radopen(u){return window.open(u);}function radalert(t){alert(t);}", True)
+                "set_title:function(){},show:function(){this.w=window.open(this.u);if(this.w)this.w.radWindow=window.__rw=this;},center:function(){},moveTo:function(){},getWindowBounds:function(){return {x:0,y:0};}}];}};}" &
+                "function radopen(u){return window.open(u);}function radalert(t){alert(t);}" &
+                "if(!window.radWindow&&window.opener&&window.opener.__rw&&window.opener.__rw.w==window)window.radWindow=window.opener.__rw;", True)
         End Sub
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
@@ -347,7 +348,7 @@ Namespace Telerik.Web.UI
         End Class
     End Namespace
 
-    ''' <summary>A calendar as a date input; SelectionChanged is raised when a new date is posted.</summary>
+    ''' <summary>A calendar as a date input; SelectionChanged is raised when the calendar posts a date.</summary>
     Public Class RadCalendar
         Inherits DateInputControl
         Public Event SelectionChanged(ByVal sender As Object, ByVal e As Calendar.SelectedDatesEventArgs)
@@ -366,12 +367,21 @@ Namespace Telerik.Web.UI
             End Get
         End Property
 
-        ''' <summary>A chosen date calls the OnDateClick handler, then posts back where the client object's autoPostBack is set.</summary>
+        ''' <summary>
+        ''' A picked date calls the OnDateClick handler, then posts back where the client object's autoPostBack is set; a typed
+        ''' date only when it is complete (Enter, or leaving the field).
+        ''' </summary>
         Protected Overrides ReadOnly Property ClientOnChange As String
             Get
-                Return String.Format("var c=$find(this.id);{0}if(c._a){1}", If(ClientEvents.OnDateClick > "", ClientEvents.OnDateClick & "(c,{});", ""), Page.ClientScript.GetPostBackEventReference(Me, ""))
+                Return String.Format("if(this._k){{this._c=1;return;}}var c=$find(this.id);{0}if(c._a){1}", If(ClientEvents.OnDateClick > "", ClientEvents.OnDateClick & "(c,{});", ""), Page.ClientScript.GetPostBackEventReference(Me, ""))
             End Get
         End Property
+
+        Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
+            writer.AddAttribute("onkeydown", "this._k=1;if(event.keyCode==13){event.preventDefault();this.blur();}")
+            writer.AddAttribute("onblur", "this._k=0;if(this._c){this._c=0;this.onchange();}")
+            MyBase.AddAttributesToRender(writer)
+        End Sub
 
         ''' <summary>The client object that $find gives: set_autoPostBack and selectDates([[year, month, day]]).</summary>
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
@@ -381,9 +391,10 @@ Namespace Telerik.Web.UI
                 "selectDates:function(d){{var t=new Date(d[0][0],d[0][1]-1,d[0][2]);$('#{0}').val(t.getFullYear()+'-'+('0'+(t.getMonth()+1)).slice(-2)+'-'+('0'+t.getDate()).slice(-2));}}}});", ClientID, AutoPostBack.ToString.ToLower), True)
         End Sub
 
-        ''' <summary>A date that the calendar itself posted back is a new selection, also where it was the last one.</summary>
+        ''' <summary>Only a date that the calendar itself posted back is a selection, also where it was the last one.</summary>
         Public Overrides Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean
-            Return MyBase.LoadPostData(postDataKey, postCollection) OrElse (SelectedDate.HasValue AndAlso postCollection("__EVENTTARGET") = UniqueID)
+            MyBase.LoadPostData(postDataKey, postCollection)
+            Return postCollection("__EVENTTARGET") = UniqueID
         End Function
 
         ''' <summary>SelectionChanged is raised only with a date, as the real calendar does.</summary>

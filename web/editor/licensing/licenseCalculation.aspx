@@ -3,7 +3,7 @@
 <asp:Content ID="Content1" ContentPlaceHolderID="cph_01" runat="server">
     <telerik:RadComboBox ID="cmb_customers" runat="server" />
     <telerik:RadComboBox ID="cmb_schemes" runat="server" />
-    <asp:Button ID="btn_get" runat="server" Text="Calculate" />
+    <asp:Button ID="btn_get" runat="server" Text="Calculate" OnClientClick="if(!checkInputs()) return false;" UseSubmitBehavior="false" />
     <asp:Table ID="tbl_pdfResults" runat="server" />
     <div id="div_results" runat="server"></div>
     <div id="div_licenseCalculation_console" runat="server"></div>
