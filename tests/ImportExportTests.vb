@@ -42,6 +42,19 @@ Public Class ImportExportTests
     End Sub
 
     <Fact>
+    Public Sub ASalesAgentExportsNoParamsOrMessages()
+        pHost.Sql("DELETE FROM agents WHERE GUID = 'sales1'")
+        pHost.Sql("INSERT INTO agents (GUID, Username, Password, AgentType, Rights) VALUES ('sales1', 'sales', MD5('sales'), 3, '12')")
+        Try
+            pBrowser.SignIn("sales", "sales")
+            Assert.DoesNotContain("cBox_Messages", pBrowser.Get(Url).Text)
+            Assert.StartsWith("True 4 ", pHost.ImportData(Click("btn_Export", "cBox_Schemes").Body, False))
+        Finally
+            pHost.Sql("DELETE FROM agents WHERE GUID = 'sales1'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AFileThatIsNotAnExportIsRefused()
         pBrowser.SignIn("admin", "admin")
         pBrowser.Get(Url)

@@ -32,7 +32,7 @@ Public Class LicenseCalculationTests
                   "('h1', 'cu1', 'sc1', 'I1', 'C1', 'K1', '2026-06-16', 10, 0), ('h2', 'cu1', 'sc1', 'I1', 'C1', 'K1', '2026-07-10', 4, 1), ('h3', 'cu1', 'sc1', 'I1', 'C1', 'K1', '2026-08-05', 0, 2)")
         pHost.Sql("INSERT INTO licensing_prices (GUID, CustomerGUID, SchemeGUID, CalculationStart, UnitPrice) VALUES ('pr1', 'cu1', 'sc1', '2026-06-01', 3)")
         File.WriteAllText(Path.Combine(SiteHost.SiteFolder, "App_Data", "extern_scheme_definitions.xml"),
-                          "<extern_schemes><customer guid=""cu1""><scheme guid=""sc1"" description=""Phones"" /></customer></extern_schemes>")
+                          "<extern_schemes><customer guid=""cu1""><scheme guid=""sc1"" description=""Phones"" /><scheme guid=""sc2"" description=""Desk's"" /></customer></extern_schemes>")
         pBrowser.SignIn("admin", "admin")
     End Sub
 
@@ -81,6 +81,7 @@ Public Class LicenseCalculationTests
     Public Sub ClientSidePageHandlersCalculateListDownloadAndRemove()
         Dim page As String = pBrowser.Get("editor/licensing/licenseCalculationBIS.aspx").Text
         Assert.Contains("arrSchemes.push({ cid:'cu1', sid:'sc1', sdesc:'Phones' });", page)
+        Assert.Contains("arrSchemes.push({ cid:'cu1', sid:'sc2', sdesc:'Desk\u0027s' });", page)
         Assert.Contains("arrFirstEntries.push({ cid:'cu1', sid:'sc1', date:'2026-06-01' });", page)
         Assert.Equal("", pBrowser.Get("handlers/licensing/licenseCalculation.ashx?y=2026&m=5&cid=cu1&cdesc=Acme&sid=sc1&sdesc=Phones").Text)
         Dim guid As String = pBrowser.Get("handlers/licensing/licenseCalculation.ashx?y=2026&m=7&cid=cu1&cdesc=Acme&sid=sc1&sdesc=Phones").Text

@@ -43,10 +43,13 @@ Public Class SchemesTests
 
     <Fact>
     Public Sub ListShowsTheSchemesFilteredByIndexAndAgent()
+        pHost.Sql("INSERT INTO schemes (GUID, Description) VALUES ('sq', 'O''Brien {1} <i>')")
         Dim page As String = pBrowser.Get(Url).Text
         Assert.Contains(">Alpha<", page)
         Assert.Contains(">Bravo<", page)
         Assert.DoesNotContain("01.01.0001", page)
+        ' The description reaches the row's scripts encoded for HTML and for the script string.
+        Assert.Contains("showDuplicateScheme(&#39;sq&#39;, &#39;O&amp;#39;Brien {1} &amp;lt;i&amp;gt;&#39;)", page)
         page = pBrowser.Get(Url & "?alphaIndex=B").Text
         Assert.DoesNotContain(">Alpha<", page)
         Assert.Contains(">Beta<", page)

@@ -45,6 +45,9 @@ Public Class SetupTests
         Assert.Contains(">8.4.0/7<", page)
         Assert.DoesNotContain("9.0.0", page)
         Assert.Contains("service.ashx?service=GenerateSoftware", page)
+        ' Without the licence's URL the links take the installation's own address.
+        pHost.SetApplication("AppVarName_License", New HelpersAutoprov.XLicense.Lic)
+        Assert.Matches("href=""http://[^/""]+/NinjaAutoprov/service\.ashx\?service=GenerateSoftware", pBrowser.Get(Url).Text)
     End Sub
 
     <Fact>

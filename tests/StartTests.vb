@@ -31,6 +31,8 @@ Public Class StartTests
         Finally
             File.WriteAllText(ini, text)
         End Try
+        ' Once the database is back, a later error no longer shows the database's message.
+        Assert.DoesNotContain("Data base is not accessible!", New Browser().Get("handlers/missing.ashx").Text)
     End Sub
 
     <Fact>

@@ -126,6 +126,8 @@ Public Class [Global]
 
     Private Sub Global_BeginRequest(sender As Object, e As EventArgs) Handles Me.BeginRequest
         Dim aExtension As String = Path.GetExtension(HttpContext.Current.Request.Path)
+        ' The application instance serves many requests, so an earlier request's message is cleared.
+        pApplicationErrorString = ""
         ' Only .aspx requests run the database checks. .ashx and .xml requests still get the
         ' no-cache headers.
         If aExtension.EndsWith(".aspx", True, System.Globalization.CultureInfo.InvariantCulture) = False Then
@@ -133,8 +135,6 @@ Public Class [Global]
             Exit Sub
         End If
         Dim C As HttpContext = HttpContext.Current
-        ' The application instance serves many requests, so an earlier request's message is cleared.
-        pApplicationErrorString = ""
 
         'leere(n) Application variablen
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_BaseURL", False)
@@ -189,8 +189,8 @@ Public Class [Global]
             sb.AppendFormat("<br><br>Stack trace:<br>{0}", Replace(HttpUtility.HtmlEncode(ex.StackTrace), Environment.NewLine, "<br>"))
             C.Response.Clear()
             C.Response.Write(sb)
-            C.Response.End()
             C.Server.ClearError()
+            C.Response.End()
         End If
     End Sub
 

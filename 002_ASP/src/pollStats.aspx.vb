@@ -162,11 +162,12 @@ Partial Class editor_phone_params_pollStats
             _intervalFloat = 1.0# / 24 '1 hour
         End If
 
-        ' DrawChart runs on every load and every timer tick. Each draw starts from an empty series
-        ' and empty axes.
+        ' DrawChart runs on every load and every timer tick. Each draw starts from an empty series,
+        ' empty axes and no marked zone.
         rChr_PollCount.Series(0).Clear()
         rChr_PollCount.PlotArea.XAxis.Clear()
         rChr_PollCount.PlotArea.YAxis.Clear()
+        rChr_PollCount.PlotArea.MarkedZones.Clear()
 
         rChr_PollCount.PlotArea.XAxis.Appearance.ValueFormat = _labelFormat
         rChr_PollCount.PlotArea.XAxis.AddRange(_fromDate.ToOADate, Now.ToOADate, _intervalFloat)
@@ -287,9 +288,9 @@ Partial Class editor_phone_params_pollStats
         _initPage()
 
         ' The chart takes the width passed in the query string minus 240 px. It falls back to 1000
-        ' px when that value is missing, non-numeric or not positive.
+        ' px when that value is missing, non-numeric or leaves no width.
         Dim _width As Integer = IIf(IsNumeric(Request.QueryString("top_width")), Request.QueryString("top_width"), 0)
-        If _width > 0 Then
+        If _width > 240 Then
             _width -= 240
         Else
             _width = 1000

@@ -672,7 +672,10 @@ Partial Class editor_phone_params_schemes
             dItem(_i_brandId).Style.Add("color", "mediumseagreen")
         End If
 
-        showDetails = String.Format("return showDetails({{0}}, '{0}', '{1}')", pTagID, pDesc)
+        ' The description enters client strings that the window title and the dialog show as HTML;
+        ' showDetails is formatted once more with the detail type, so its braces are doubled there.
+        pDesc = HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(pDesc))
+        showDetails = String.Format("return showDetails({{0}}, '{0}', '{1}')", pTagID, pDesc.Replace("{", "{{").Replace("}", "}}"))
         duplicateScheme = String.Format("showDuplicateScheme('{0}', '{1}')", pTagID, pDesc)
 
         pSB = New Text.StringBuilder
@@ -822,6 +825,7 @@ Partial Class editor_phone_params_schemes
             rDate.SelectedDate = CDate(Request.Form(gItem.UniqueID + "$TB_" + _i_validUntil))
             pTempDate = rDate.SelectedDate
         Catch
+            If Request.Form(gItem.UniqueID + "$TB_" + _i_validUntil) > "" Then errors.Add(_e_invalidDate)
         End Try
 
         If pAlphaNumeric = "" Then errors.Add(_e_emptyPhoneID)

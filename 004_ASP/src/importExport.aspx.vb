@@ -265,6 +265,8 @@ Public Class editor_system_importExport
         If vars.agent.AgentType >= HelpersObnorelPublic.Enums.AgentType.Sales Then
             Me.cBox_Messages.Visible = False
             Me.cBox_ParamsError.Visible = False
+            Me.cBox_Messages.Checked = False
+            Me.cBox_ParamsError.Checked = False
         End If
 
         ' This is evaluated only on the first GET, when fallback is enabled or this server is the

@@ -302,11 +302,12 @@ Partial Public Class editor_system_pollStats
             xStep = 1 / 24
         End If
 
-        ' DrawChart runs twice on a timer postback (Page_Load, then Tick), so the series and both
-        ' axes are cleared first, or points and ranges would be added twice.
+        ' DrawChart runs twice on a timer postback (Page_Load, then Tick), so the series, both axes
+        ' and the marked zones are cleared first, or points, ranges and zones would be added twice.
         rChr_PollCount.Series(0).Clear()
         rChr_PollCount.PlotArea.XAxis.Clear()
         rChr_PollCount.PlotArea.YAxis.Clear()
+        rChr_PollCount.PlotArea.MarkedZones.Clear()
 
         rChr_PollCount.PlotArea.XAxis.Appearance.ValueFormat = valFormat
         rChr_PollCount.PlotArea.XAxis.AddRange(timeFrom.ToOADate(), Now.ToOADate(), xStep)

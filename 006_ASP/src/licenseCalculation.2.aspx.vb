@@ -88,7 +88,7 @@ Partial Class editor_licensing_licenseCalculation
 
   Private Function RemoveInvalidFileNameChars(ByVal fileName As String) As String
     For Each ch In Path.GetInvalidFileNameChars
-      fileName = fileName.Replace(ch, "*")
+      fileName = fileName.Replace(ch, "_")
     Next
     Return fileName
   End Function
@@ -268,7 +268,7 @@ Partial Class editor_licensing_licenseCalculation
       'icon + link
       Dim hlPDF As New HyperLink
       divContainer.Controls.Add(hlPDF)
-      hlPDF.NavigateUrl = String.Format("?pdf={0}&y={1}&m={2}&cus={3}&sch={4}", hardcopyGUID, year, month, customerDesc, schemeDesc)
+      hlPDF.NavigateUrl = String.Format("?pdf={0}&y={1}&m={2}&cus={3}&sch={4}", hardcopyGUID, year, month, HttpUtility.UrlEncode(customerDesc), HttpUtility.UrlEncode(schemeDesc))
       hlPDF.Target = "_blank"
       'icon container
       Dim divIconContainer As New HtmlGenericControl("div")
@@ -652,7 +652,7 @@ Partial Class editor_licensing_licenseCalculation
                 guid = lrcFind.GUID
               End If
               'render even if found or added into db
-              If (guid > "") Then Rendering.DrawPDFtIcon(tbl_pdfResults, guid, y, m, cmb_customers.SelectedItem.Text, cmb_schemes.SelectedItem.Value)
+              If (guid > "") Then Rendering.DrawPDFtIcon(tbl_pdfResults, guid, y, m, cmb_customers.SelectedItem.Text, cmb_schemes.SelectedItem.Text)
             Next
           Next
         End If

@@ -93,7 +93,7 @@ Partial Class editor_licensing_licenseCalculationBIS
             For Each cal_scheme As AutoprovLibs.v2.Structures.ExternSchemesDefinition.Customer.ExternScheme In eS.ExternSchemes
                 ' Doubled braces are needed because AppendFormat would otherwise read them as
                 ' format items.
-                sb.AppendFormat(CRLF & "arrSchemes.push({{ cid:'{0}', sid:'{1}', sdesc:'{2}' }});", eS.CustomerGUID, cal_scheme.SchemeGUID, cal_scheme.Description)
+                sb.AppendFormat(CRLF & "arrSchemes.push({{ cid:'{0}', sid:'{1}', sdesc:'{2}' }});", eS.CustomerGUID, cal_scheme.SchemeGUID, HttpUtility.JavaScriptStringEncode(cal_scheme.Description))
             Next
         Next
 
@@ -145,8 +145,9 @@ Partial Class editor_licensing_licenseCalculationBIS
         sb.AppendFormat(CRLF & "  var sid = $('#{0}').val(), sdesc = $('#{0} option:selected').text();", Me.dd_schemes.ClientID)
 
         sb.Append(CRLF & "    var firstDate=null;")
-        ' The SQL groups by customer and scheme, so at most one entry matches.
-        sb.Append(CRLF & "    for (var i=0; i<arrFirstEntries.length; i++) if (cid==arrFirstEntries[i].cid && sid==arrFirstEntries[i].sid) firstDate=new Date(arrFirstEntries[i].date);")
+        ' The SQL groups by customer and scheme, so at most one entry matches. With a time the date
+        ' is read as local time, not as UTC midnight.
+        sb.Append(CRLF & "    for (var i=0; i<arrFirstEntries.length; i++) if (cid==arrFirstEntries[i].cid && sid==arrFirstEntries[i].sid) firstDate=new Date(arrFirstEntries[i].date + 'T00:00');")
         ' If the customer and scheme have no history rows, no months are rendered.
         sb.Append(CRLF & "    if (firstDate==null) return;")
 
@@ -220,7 +221,7 @@ Partial Class editor_licensing_licenseCalculationBIS
         ' month loop therefore waits for each handler call before drawing the next cell.
         sb.Append(CRLF & "        async: false,")
         sb.AppendFormat(CRLF & "  url: '{0}',", Me.ResolveUrl("~/handlers/licensing/licenseCalculation.ashx"))
-        sb.Append(CRLF & "        data: 'y={0}&m={1}&cid={2}&cdesc={3}&sid={4}&sdesc={5}'.format(y, m, cid, cdesc, sid, sdesc)")
+        sb.Append(CRLF & "        data: { y:y, m:m, cid:cid, cdesc:cdesc, sid:sid, sdesc:sdesc }")
         sb.Append(CRLF & "    }).responseText;")
         sb.Append(CRLF & "}")
 

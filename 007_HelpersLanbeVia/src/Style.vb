@@ -87,7 +87,7 @@ Public Class Style
             cssStyle.Append(" .RadGrid_HomeCockpit .rgEditRow td {")
             cssStyle.Append("    color: Black;")
             cssStyle.Append("    background-color: #c0c0c0;")
-            cssStyle.Append("    white-space: #nowrap;")
+            cssStyle.Append("    white-space: nowrap;")
             cssStyle.Append(" }")
 
             'Selected Row in MasterCommandRow

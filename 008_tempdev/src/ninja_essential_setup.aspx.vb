@@ -140,7 +140,7 @@ Partial Class temp_dev_setup
         Dim staticController_URL As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("div")
         Dim pAutoprovURL As String = IIf(pLicense.autoprovURL > "", pLicense.autoprovURL, String.Format("http://{0}/NinjaAutoprov/", HelpersObnorelPublic.HTTP.GetLocalHostAddress))
 
-        Dim exeFileDownloadURI = HelpersAutoprov.Services.BuildServiceURL(pLicense.autoprovURL, HelpersAutoprov.Services.Service.GenerateSoftware, "", "", Helpers.BrandSetups.getCodedScheme(gScheme.GUID, fileExtension))
+        Dim exeFileDownloadURI = HelpersAutoprov.Services.BuildServiceURL(pAutoprovURL, HelpersAutoprov.Services.Service.GenerateSoftware, "", "", Helpers.BrandSetups.getCodedScheme(gScheme.GUID, fileExtension))
 
         With aController
             .Controls.Add(staticController)
