@@ -36,12 +36,13 @@ Public Class GridTestPage
         pColumns.Add(New HelpersLanbeVia.RadGrid.GridColumn("delete", True, "", 1, GridButtonColumnType.ImageButton, "Delete", "", "del.png"))
         HelpersLanbeVia.RadGrid.RenderTableView(pGrid.MasterTableView, pColumns)
         pGrid.MasterTableView.DataKeyNames = New String() {"GUID"}
+        HelpersLanbeVia.RadWindow.SetRadWindowScripts()
         MyBase.OnInit(e)
     End Sub
 
 End Class
 
-''' <summary>Job 9: the grid helpers of HelpersLanbeVia on the grid replacement.</summary>
+''' <summary>Job 9: the grid and window helpers of HelpersLanbeVia on the grid replacement.</summary>
 Public Class GridTests
 
     <Fact>
@@ -64,6 +65,16 @@ Public Class GridTests
         Dim answer As SiteHost.Answer = b.Post("test.aspx", New Dictionary(Of String, String) From {{"btn_export", "x"}})
         Assert.StartsWith("""Name""" & vbCrLf & """Alpha""" & vbCrLf & """Beta""" & vbCrLf, answer.Text)
         Assert.Contains("attachment; filename=RadGridExport.csv", answer.Headers("Content-Disposition"))
+    End Sub
+
+    <Fact>
+    Public Sub RefreshParentPageSetsTheParamsInTheOpenersQuery()
+        Dim page As String = New Browser With {.PageType = "GridTestPage, Tests"}.Get("test.aspx").Text
+        Dim js As New Jint.Engine
+        js.Execute("var window = { radWindow: { BrowserWindow: { location: { href: 'http://h/list.aspx?a=1&b=2', search: '?a=1&b=2' } } } };")
+        js.Execute(Text.RegularExpressions.Regex.Match(page, "<script type=""text/javascript"">(\s*function GetRadWindow.*?)</script>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value)
+        js.Execute("radWin_RefreshParentPage('b=9&c=3');")
+        Assert.Equal("http://h/list.aspx?a=1&b=9&c=3", js.Evaluate("window.radWindow.BrowserWindow.location.href").ToString)
     End Sub
 
 End Class

@@ -97,6 +97,37 @@ Public Class LicenseCalculationTests
         Assert.Equal("You are not allowed to see this page!", pBrowser.Get("editor/licensing/licenseCalculationBIS.aspx").Text)
     End Sub
 
+    ''' <summary>
+    ''' A stand-in for the jQuery calls of the page's script: the selections, the hard copies that the
+    ''' first request answers, and the query strings of the calculation requests, as jQuery sends them.
+    ''' </summary>
+    Private Const JQueryOfTheScript As String =
+        "var sel = { '#ctl00_cph_01_dd_customers': 'cu1', '#ctl00_cph_01_dd_customers option:selected': 'Smith & Sons', '#ctl00_cph_01_dd_schemes': 'sc1', '#ctl00_cph_01_dd_schemes option:selected': 'Phones' };" &
+        "var window = {}, clicks = [], calls = [], hrefs = [], copies = [];" &
+        "function $(s) { if (typeof s == 'function') { s(); return; }" &
+        "  var o = { val: function () { return sel[s]; }, text: function () { return sel[s]; }, find: function () { return { length: 0 }; }," &
+        "            click: function (h) { clicks.push(h); return o; }, attr: function (n, v) { if (n == 'href') hrefs.push(v); return o; } };" &
+        "  ['addClass', 'removeClass', 'prependTo', 'append', 'html', 'remove', 'change', 'empty'].forEach(function (n) { o[n] = function () { return o; }; });" &
+        "  return o; }" &
+        "$.ajax = function (o) { if (o.success) { o.success(copies); return; }" &
+        "  var d = o.data; if (typeof d != 'string') d = Object.keys(d).map(function (k) { return k + '=' + encodeURIComponent(d[k]); }).join('&');" &
+        "  calls.push(d); return { responseText: 'g' + calls.length }; };"
+
+    <Fact>
+    Public Sub ClientSideCalculationStartsAtTheFirstMonthWestOfUtcAndTakesTheCustomersOwnCopies()
+        Dim page As String = pBrowser.Get("editor/licensing/licenseCalculationBIS.aspx").Text
+        Dim js As New Jint.Engine(Sub(o) o.TimeZone = TimeZoneInfo.CreateCustomTimeZone("West", TimeSpan.FromHours(-5), "West", "West"))
+        js.Execute(JQueryOfTheScript)
+        js.Execute(Regex.Match(page, "(var arrHardCopies.*?)//\]\]>", RegexOptions.Singleline).Groups(1).Value)
+        js.Execute("copies = [{ Year: 2026, Month: 6, GUID: 'stored' }]; clicks[0]({ preventDefault: function () {} });")
+        Assert.Equal("y=2026&m=7&cid=cu1&cdesc=Smith%20%26%20Sons&sid=sc1&sdesc=Phones", js.Evaluate("calls[0]").ToString)
+        Assert.Contains("?guid=stored&y=2026&m=6", js.Evaluate("hrefs[0]").ToString)
+        ' The next choice has no stored copies: June is calculated, and every month is listed once.
+        js.Execute("copies = []; calls = []; hrefs = []; clicks[0]({ preventDefault: function () {} });")
+        Assert.Equal("y=2026&m=6&cid=cu1&cdesc=Smith%20%26%20Sons&sid=sc1&sdesc=Phones", js.Evaluate("calls[0]").ToString)
+        Assert.Equal(Months, CInt(js.Evaluate("calls.length").ToObject))
+    End Sub
+
     <Fact>
     Public Sub PricingListsTheSchemesAndSavesAndDeletesPrices()
         Const url As String = "editor/licensing/licensePricing.aspx"
@@ -122,7 +153,10 @@ Public Class LicenseCalculationTests
     <Fact>
     Public Sub StatisticsAnswerTheLicencesPerDayOfTheChosenSchemes()
         pHost.Sql("INSERT INTO licensekeys (GUID, SchemeGUID, LicenseKey, LicenseCounter, LicenseDate) VALUES ('q1', 'sc1', 'A', 2, '2026-11-02 10:00'), ('q2', 'sc1', 'B', 3, '2026-11-02 12:00'), ('q3', 'sc9', 'C', 1, '2026-11-02')")
-        Assert.Matches("<option value=""sc1"">\s*Phones\s*</option>", pBrowser.Get("editor/licensing/licenseStats.aspx").Text)
+        Dim page As String = pBrowser.Get("editor/licensing/licenseStats.aspx").Text
+        Assert.Matches("<option value=""sc1"">\s*Phones\s*</option>", page)
+        ' The chart's data source reads the day as a date.
+        Assert.Matches("schema: \{\s*model: \{\s*fields: \{\s*LicenseDay: \{\s*type: 'date'", page)
         Assert.Equal("[{""SchemeGUID"":""sc1"",""LicenseDay"":""2026-11-02"",""LicenseCounter"":5}]",
                      pBrowser.Get("handlers/licensing/licenseStats.ashx?schemes=sc1&date_start=2026-11-1&date_end=2026-11-2").Text)
     End Sub

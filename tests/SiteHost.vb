@@ -129,7 +129,8 @@ Public Class SiteHost
         Dim ctx As New HttpContext(wr)
         HttpContext.Current = ctx
         Try
-            CType(Activator.CreateInstance(Type.GetType(pageType, True)), IHttpHandler).ProcessRequest(ctx)
+            ctx.Handler = CType(Activator.CreateInstance(Type.GetType(pageType, True)), IHttpHandler)
+            ctx.Handler.ProcessRequest(ctx)
             ctx.Response.Flush()
         Catch ex As Threading.ThreadAbortException
             Threading.Thread.ResetAbort()
