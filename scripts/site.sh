@@ -4,10 +4,9 @@
 set -e
 ROOT="$(cd "$(dirname "$0")/.." && pwd)"
 SITE="$1"
-dotnet build "$ROOT/001_part/src/App.vbproj" -c Release -nologo -v q -o "$ROOT/.run/build" >"$ROOT/.run/build.log" 2>&1 || { cat "$ROOT/.run/build.log"; exit 1; }
+dotnet build "$ROOT/web/App.vbproj" -c Release -nologo -v q -o "$ROOT/.run/build" >"$ROOT/.run/build.log" 2>&1 || { cat "$ROOT/.run/build.log"; exit 1; }
 mkdir -p "$SITE/bin"
-(cd "$ROOT/web" && find . -type f ! -name '*.vb' ! -name 'config.ini' | while read -r f; do mkdir -p "$SITE/$(dirname "$f")"; cp "$f" "$SITE/$f"; done)
-mkdir -p "$SITE/temp_dev" && cp "$ROOT"/008_tempdev/src/temp_dev/*.aspx "$SITE/temp_dev/"
+(cd "$ROOT/web" && find . -type f ! -name '*.vb' ! -name '*.vbproj' ! -name 'config.ini' ! -path './bin/*' ! -path './obj/*' | while read -r f; do mkdir -p "$SITE/$(dirname "$f")"; cp "$f" "$SITE/$f"; done)
 cp "$ROOT"/.run/build/*.dll "$SITE/bin/"
 # The script libraries from their npm packages (package.json), at the paths that the pages use.
 [ -d "$ROOT/node_modules/@progress/kendo-theme-default" ] || (cd "$ROOT" && npm install --no-audit --no-fund >"$ROOT/.run/npm.log" 2>&1) || { cat "$ROOT/.run/npm.log"; exit 1; }
