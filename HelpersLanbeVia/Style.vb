@@ -189,27 +189,27 @@ Public Class Style
         Public Shared Sub SetStyle_Autoprov()
             Dim cssStyle As New System.Text.StringBuilder
             ' Only adds line breaks between fragments; CSS reads them as whitespace.
-            Dim NSeparated As String = Environment.NewLine
+            Dim eol As String = Environment.NewLine
 
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgRow td,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgAltRow td,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgEditRow td,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgFooter td,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgFilterRow td,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgSelectedRow td,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgHeader,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgResizeCol,")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgGroupHeader td")
-            cssStyle.Append(NSeparated & "{")
-            cssStyle.Append(NSeparated & "   font-size:11px !important;")
-            cssStyle.Append(NSeparated & "   padding-left:2px !important;")
-            cssStyle.Append(NSeparated & "   padding-right:2px !important;")
-            cssStyle.Append(NSeparated & "}")
-            cssStyle.Append(NSeparated & ".RadGrid_Default .rgFilterRow")
-            cssStyle.Append(NSeparated & "{")
-            cssStyle.Append(NSeparated & "   color:silver !important;")
-            cssStyle.Append(NSeparated & "   background-color:gray !important;")
-            cssStyle.Append(NSeparated & "}")
+            cssStyle.Append(eol & ".RadGrid_Default .rgRow td,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgAltRow td,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgEditRow td,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgFooter td,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgFilterRow td,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgSelectedRow td,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgHeader,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgResizeCol,")
+            cssStyle.Append(eol & ".RadGrid_Default .rgGroupHeader td")
+            cssStyle.Append(eol & "{")
+            cssStyle.Append(eol & "   font-size:11px !important;")
+            cssStyle.Append(eol & "   padding-left:2px !important;")
+            cssStyle.Append(eol & "   padding-right:2px !important;")
+            cssStyle.Append(eol & "}")
+            cssStyle.Append(eol & ".RadGrid_Default .rgFilterRow")
+            cssStyle.Append(eol & "{")
+            cssStyle.Append(eol & "   color:silver !important;")
+            cssStyle.Append(eol & "   background-color:gray !important;")
+            cssStyle.Append(eol & "}")
 
             ' Passes an empty key, unlike every other setter in this file.
             HelpersObnorelPublic.Styles.RegisterStyleBlock(cssStyle, "")
@@ -453,8 +453,8 @@ Public Class Style
             cssStyle.Append(".RadPanelBar_HomeCockpit .rpLink,")
             cssStyle.Append(".RadPanelBar_HomeCockpit .rpExpanded")
             cssStyle.Append("{")
-            ' Panel bar sprite rows are 200px apart: normal at 0, hover and focus at -200 (396),
-            ' selected at -400 (401).
+            ' Panel bar sprite rows are 200px apart: normal at 0, hover and focus at -200,
+            ' selected at -400.
             cssStyle.Append("	background-position: 0 0;")
             cssStyle.Append("}")
             cssStyle.Append(".RadPanelBar_HomeCockpit .rpFocused,")
@@ -666,7 +666,7 @@ Public Class Style
             cssStyle.AppendFormat(" background: url('{0}rcbSpriteIE6.png') no-repeat;", _skinFolder)
             cssStyle.Append("}")
             ' Input cell rows in rcbSprite.png are 24px apart: 0 normal, hovered and focused; -24
-            ' hovered read-only; -48 focused read-only; -72 disabled (809).
+            ' hovered read-only; -48 focused read-only; -72 disabled.
             cssStyle.Append(".RadComboBox_HomeCockpit td.rcbInputCellLeft { background-position: 0 0; }")
             cssStyle.Append(".RadComboBox_HomeCockpit td.rcbInputCellRight { background-position: 100% 0; }")
             cssStyle.Append(".RadComboBox_HomeCockpit .rcbHovered .rcbInputCellLeft { background-position: 0 0; }")
@@ -722,7 +722,7 @@ Public Class Style
             cssStyle.Append("}")
             ' The arrow row starts 96px down and each tile is 18px wide. Right and left tiles for
             ' each state: normal 0 and -18, hovered -36 and -54, focused -72 and -90, disabled
-            ' -108 and -126 (811). Each state pair takes 36px.
+            ' -108 and -126. Each state pair takes 36px.
             cssStyle.Append(".RadComboBox_HomeCockpit td.rcbArrowCellLeft { background-position: -18px -96px; }")
             cssStyle.Append(".RadComboBox_HomeCockpit td.rcbArrowCellRight { background-position: 0 -96px; }")
             cssStyle.Append(".RadComboBox_HomeCockpit .rcbHovered .rcbArrowCellLeft { background-position: -54px -96px; }")
@@ -732,7 +732,7 @@ Public Class Style
             cssStyle.Append(".RadComboBox_HomeCockpit td.rcbArrowCellHidden,")
             cssStyle.Append(".RadComboBox_HomeCockpit .rcbHovered td.rcbArrowCellHidden,")
             ' A hidden arrow is 3px wide. Offset -15 shows pixels 15 to 18 of the normal tile, its
-            ' last 3px. Hovered -51, focused -87 and disabled -123 (630) each take the last 3px of
+            ' last 3px. Hovered -51, focused -87 and disabled -123 each take the last 3px of
             ' their own tile.
             cssStyle.Append(".RadComboBox_HomeCockpit .rcbFocused td.rcbArrowCellHidden { background-position: -15px -96px; }")
             cssStyle.Append(".RadComboBox_HomeCockpit table.rcbDisabled td.rcbArrowCellHidden { background-position: -123px -96px; }")
@@ -951,7 +951,7 @@ Public Class Style
             cssStyle.Append(" width: 15px;")
             cssStyle.Append(" height: 9px;")
             ' The "more results" arrow is a 15 by 9 tile at -157 -103; on hover it moves to -188
-            ' -103 (856).
+            ' -103.
             cssStyle.Append(" background-position: -157px -103px;")
             cssStyle.Append(" text-indent: -9999px;")
             cssStyle.Append(" overflow: hidden;")

@@ -18,8 +18,8 @@ Public Class [Global]
     ''' failure repeats the whole check on the next .aspx request.
     ''' </summary>
     Private Sub CheckDb()
-        Dim aj As AutoprovLibs.v2.Structures.Config = AutoprovLibs.v2.Config.GetConfig(False)
-        If aj.AppCheckDB Then
+        Dim aAppConfig As AutoprovLibs.v2.Structures.Config = AutoprovLibs.v2.Config.GetConfig(False)
+        If aAppConfig.AppCheckDB Then
             'prevent multiple sessions to check/import the database
             Application.Lock()
             Dim aConfig As XLicense.Lic = CType(Application.Item("AppVarName_License"), XLicense.Lic)
@@ -31,11 +31,11 @@ Public Class [Global]
                     ' and get logged.
                     Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.SQL_Server, aConfig.Licensing.Enabled, aConfig.Licensing.UseInternRequest)
                     If Queries.CheckDB.ImportBaseConfiguration Then
-                        Dim ab() As Byte = Queries.CheckDB.BaseConfigurationData
+                        Dim aBaseConfiguration() As Byte = Queries.CheckDB.BaseConfigurationData
                         ' These values are passed only to fill ImportData's parameters. They are
                         ' not read afterwards.
-                        Dim c1PerformReplaceFileAssocPath, c2IsImported, c3IsExported As Boolean, c4TargetVersion, c5UpdateFromCountItems, c6UpdateToCountItems, c7ImportedCountItems As New Integer
-                        ImportData(ab, c1PerformReplaceFileAssocPath, c4TargetVersion, c5UpdateFromCountItems, c6UpdateToCountItems, c7ImportedCountItems, c3IsExported, c2IsImported)
+                        Dim performReplaceFileAssocPath, isImported, isExported As Boolean, targetVersion, updateFromCountItems, updateToCountItems, importedCountItems As New Integer
+                        ImportData(aBaseConfiguration, performReplaceFileAssocPath, targetVersion, updateFromCountItems, updateToCountItems, importedCountItems, isExported, isImported)
                     End If
                 Catch ex As Exception
                     aAllGood = False
@@ -59,9 +59,9 @@ Public Class [Global]
             ' for them too.
             If aAllGood Then
                 'set config var to not check again
-                aj = AutoprovLibs.v2.Config.GetConfig(True)
-                aj.AppCheckDB = False
-                AutoprovLibs.v2.Config.SaveConfig(aj)
+                aAppConfig = AutoprovLibs.v2.Config.GetConfig(True)
+                aAppConfig.AppCheckDB = False
+                AutoprovLibs.v2.Config.SaveConfig(aAppConfig)
             End If
             Application.UnLock()
         End If
@@ -134,7 +134,6 @@ Public Class [Global]
             'exit if page is not a aspx page
             Exit Sub
         End If
-        Dim C As HttpContext = HttpContext.Current
 
         'leere(n) Application variablen
         HelpersAutoprov.Application.SetApplicationGlobalVariable("Application_BaseURL", False)

@@ -608,12 +608,12 @@ Partial Class editor_licensing_licenseCalculation
       Else
         'select first day, calculation start period
         Dim chk As String = String.Format("CustomerGUID='{0}' AND SchemeGUID='{1}' ORDER BY CreatedDate ASC LIMIT 1", EscapeSql(customerGUID), EscapeSql(schemeGUID))
-        Dim dt2 As DateTime = SQL2.SELECT_SCALAR_FROM_TABLE(DBTables.requestHistory, "CreatedDate", chk, GetType(DateTime))
+        Dim dFirst As DateTime = SQL2.SELECT_SCALAR_FROM_TABLE(DBTables.requestHistory, "CreatedDate", chk, GetType(DateTime))
         'now
         Dim dLast As DateTime = New Date(Date.Today.Year, Date.Today.Month, 1)
         Dim dThis As DateTime = dLast.AddSeconds(-1) 'last second of the month before 'dLast'   
         'checks
-        If dt2.Year = 1899 Then
+        If dFirst.Year = 1899 Then
           HelpersObnorelPublic.Notification.DialogBox.ShowDialogBox("No data found for this customer/profile combination!", False, 5)
         Else
           'load data already calculated
@@ -630,8 +630,8 @@ Partial Class editor_licensing_licenseCalculation
           Dim y As Integer
           Dim mStart, mEnd As Integer
           Dim guid As String
-          For y = dt2.Year To dThis.Year
-            mStart = IIf(y = dt2.Year, dt2.Month, 1)
+          For y = dFirst.Year To dThis.Year
+            mStart = IIf(y = dFirst.Year, dFirst.Month, 1)
             mEnd = IIf(y = dThis.Year, dThis.Month, 12)
             For m As Integer = mStart To mEnd
               guid = ""

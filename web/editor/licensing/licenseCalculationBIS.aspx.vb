@@ -53,7 +53,7 @@ Partial Class editor_licensing_licenseCalculationBIS
                 Me.pIsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsMelvaRexSuperAdmin(Me.pLicense.customerGUID, Me.vars.agent.AgentType)
             End With
 
-            Me.LodJS()
+            Me.LoadJS()
         End If
     End Sub
 
@@ -61,7 +61,7 @@ Partial Class editor_licensing_licenseCalculationBIS
         Me._initPage()
     End Sub
 
-    Private Sub LodJS()
+    Private Sub LoadJS()
         Dim sb As New Text.StringBuilder
         Dim CRLF As String = Environment.NewLine
 

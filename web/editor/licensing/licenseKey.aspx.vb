@@ -92,9 +92,6 @@ Public Class editor_licensing_licenseKey
       _license = DirectCast(Application("AppVarName_License"), Lic)
       _IsWwwMyProvisioningSuperAdmin = HelpersAutoprov.Common.IsMelvaRexSuperAdmin(_license.customerGUID, vars.agent.AgentType)
 
-      Dim dtName1 As String = DB.GetTableName(dbTables.Licensing)
-      Dim dtName2 As String = DB.GetTableName(dbTables.LicensingParams)
-
       ' LoadLabels reads vars.Language, so it must run after the session check.
       LoadLabels()
       LoadJS()

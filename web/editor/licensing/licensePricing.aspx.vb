@@ -222,9 +222,9 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
           End With
 
           If dataItem.ItemIndex > -1 Then
-            Dim pLy As Date = CDate(pBox2.Text)
+            Dim pDate As Date = CDate(pBox2.Text)
             ' Dates before 1900 are not preselected, so the picker is left empty for them.
-            If pLy.Year > 1899 Then
+            If pDate.Year > 1899 Then
               RadDate.SelectedDate = CDate(pBox2.Text)
             End If
           End If
@@ -240,7 +240,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
 
   Protected Sub rGrid_ItemCommand(ByVal sender As Object, ByVal e As Telerik.Web.UI.GridCommandEventArgs) Handles rGrid.ItemCommand
     Dim pGUID = ""
-    Dim pBo As Boolean = False
+    Dim pDone As Boolean = False
 
     ' Hiding the command bar does not stop these commands from being posted, so saving and
     ' deleting are refused here without the edit right.
@@ -284,15 +284,15 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
         End Try
 
         Dim pUnitPrice As Double = HelpersObnorelPublic.Common.StringToDouble(pValues(pi_UnitPrice))
-        pBo = Queries2.Licensing.SaveLicensePricing(pGUID, hid_customerGUID.Value, hid_schemeGUID.Value, "", pCalculationStart, pUnitPrice)
+        pDone = Queries2.Licensing.SaveLicensePricing(pGUID, hid_customerGUID.Value, hid_schemeGUID.Value, "", pCalculationStart, pUnitPrice)
 
       Case pc_delete
-        pBo = Queries2.Common.DELETE_FROM_TABLE("", dbTables.Licensing_Prices, pGUID, pi_GUID)
+        pDone = Queries2.Common.DELETE_FROM_TABLE("", dbTables.Licensing_Prices, pGUID, pi_GUID)
 
     End Select
 
     ' The grid is refreshed only after a save or delete succeeded.
-    If pBo Then
+    If pDone Then
       e.Item.OwnerTableView.OwnerGrid.Rebind()
     End If
   End Sub

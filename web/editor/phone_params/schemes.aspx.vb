@@ -357,27 +357,27 @@ Partial Class editor_phone_params_schemes
 
     Protected Sub btn_DuplicateScheme_Click(sender As Object, e As ImageClickEventArgs) Handles btn_DuplicateScheme.Click
         Dim pSGuid, pGuid_NEW, pRadSelection As String
-        Dim pDuplicateParams, pDuplicateGroups, pDupliacteAccount As Boolean
+        Dim pDuplicateGroups, pDuplicateAccount As Boolean
 
         pSGuid = Request.Form(hid_ExportSchemeGUID.UniqueID)
         If pSGuid > "" Then
             pGuid_NEW = ""
             pDuplicateGroups = False
-            pDupliacteAccount = False
+            pDuplicateAccount = False
 
             pRadSelection = Request.Form(rad_DuplicateScheme.UniqueID)
             If pRadSelection = CStr(enuDuplicateSchemeMethod.Schemes_Params) Then
                 pDuplicateGroups = False
-                pDupliacteAccount = False
+                pDuplicateAccount = False
             ElseIf pRadSelection = CStr(enuDuplicateSchemeMethod.Schemes_Params_Groups) Then
                 pDuplicateGroups = True
-                pDupliacteAccount = False
+                pDuplicateAccount = False
             ElseIf pRadSelection = CStr(enuDuplicateSchemeMethod.Schemes_Params_Groups_Accounts) Then
                 pDuplicateGroups = True
-                pDupliacteAccount = True
+                pDuplicateAccount = True
             End If
 
-            If Queries2.Schemes.duplicateScheme(pSGuid, pGuid_NEW, pDuplicateGroups, pDupliacteAccount) Then
+            If Queries2.Schemes.duplicateScheme(pSGuid, pGuid_NEW, pDuplicateGroups, pDuplicateAccount) Then
                 If vars.agent.AgentType = HelpersObnorelPublic.Enums.AgentType.operatorCountry Then
                     vars.agent.Schemes.Add(pGuid_NEW)
                     Queries2.Agents.UpdateSchemes(vars.agent.GUID, HelpersObnorelPublic.Common.ArrayToString(vars.agent.Schemes, ";"))
@@ -623,7 +623,7 @@ Partial Class editor_phone_params_schemes
     Private Sub rGridItemDataBound(dItem As GridDataItem)
         Dim pTagID As String
         Dim pDesc As String
-        Dim pVersionInfo_numeric, pImage, pURLqs As String
+        Dim pImage, pURLqs As String
         Dim sTag(5) As String
         Dim showDetails, showMessageEditor, duplicateScheme As String
         Dim pMaxLicences As Integer

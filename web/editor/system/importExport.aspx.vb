@@ -89,7 +89,7 @@ Public Class editor_system_importExport
 
             Dim agent As HelpersObnorelPublic.Structures.Agent = vars.agent
 
-            Me._rightEdit = HelpersObnorelPublic.PageRights.HasRight(agent, 12)
+            Me._rightEdit = HelpersObnorelPublic.PageRights.HasRight(agent, Enums.Rights.AgentsEdit)
             Me._license = DirectCast(Application("AppVarName_License"), XLicense.Lic)
             HelpersObnorelPublic.PageRights.HasPageRights(agent, Me._rightEdit, Me._rightEdit, "You are not allowed to see this page!")
 

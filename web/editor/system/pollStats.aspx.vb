@@ -119,22 +119,22 @@ Partial Public Class editor_system_pollStats
 
     Private Sub LoadLabels()
         Dim rm As Resources.ResourceManager = HelpersObnorelPublic.Resources.GetResourceManager(vars.Language)
-        Dim gr As String = "editor_builder_phone_params_pollStats"
-        Dim sr As String = ""
+        Dim pageName As String = "editor_builder_phone_params_pollStats"
+        Dim prefix As String = ""
         'page
-        HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 1, False)
-        _t_pageTitle = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 2, True)
+        HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 1, False)
+        _t_pageTitle = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 2, True)
         'period
-        HelpersObnorelPublic.Resources.GetControlString(rm, gr, sr, True, lbl_period)
+        HelpersObnorelPublic.Resources.GetControlString(rm, pageName, prefix, True, lbl_period)
         'max licenses
-        HelpersObnorelPublic.Resources.GetControlString(rm, gr, sr, True, lbl_maxLicenses)
-        _t_period_hour = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 11, True)
-        _t_period_threeHours = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 12, True)
-        _t_period_sixHours = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 13, True)
-        _t_period_twelveHours = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 14, True)
-        _t_period_day = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 15, True)
-        _t_period_threeDays = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 16, True)
-        _t_period_week = HelpersObnorelPublic.Resources.GetString(rm, gr, sr, 17, True)
+        HelpersObnorelPublic.Resources.GetControlString(rm, pageName, prefix, True, lbl_maxLicenses)
+        _t_period_hour = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 11, True)
+        _t_period_threeHours = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 12, True)
+        _t_period_sixHours = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 13, True)
+        _t_period_twelveHours = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 14, True)
+        _t_period_day = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 15, True)
+        _t_period_threeDays = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 16, True)
+        _t_period_week = HelpersObnorelPublic.Resources.GetString(rm, pageName, prefix, 17, True)
     End Sub
 
     Private Sub LoadObjects()
