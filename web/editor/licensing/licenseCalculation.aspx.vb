@@ -202,14 +202,14 @@ Partial Class editor_licensing_licenseCalculation
     Dim customerGUID As String = cmb_customers.SelectedItem.Value
     Dim sql As New StringBuilder
     sql.AppendFormat("SELECT DISTINCT(SchemeGUID) FROM {0} WHERE CustomerGUID='{1}'", DBTables.requestHistory, EscapeSql(customerGUID))
-    Dim dt As ArrayList = SQL2.GetArrayList(sql)
+    Dim schemeGUIDs As ArrayList = SQL2.GetArrayList(sql)
     Dim txt As String = ""
     Dim xmlFilename As String = Path.Combine(AutoprovLibs.v2.Config.GetConfig(False).AppDataFolder, "extern_scheme_definitions.xml")
     Dim xml As String = InOut.ReadTextData(xmlFilename, txt)
-    Dim db As ExternSchemesDefinition = HelpersObnorelPublic.Data.XMLtoGeneric(Of ExternSchemesDefinition)(xml, "extern_schemes")
+    Dim externSchemes As ExternSchemesDefinition = HelpersObnorelPublic.Data.XMLtoGeneric(Of ExternSchemesDefinition)(xml, "extern_schemes")
     cmb_schemes.Items.Clear()
-    For Each guid As String In dt
-      For Each c As ExternSchemesDefinition.Customer In db.Customers
+    For Each guid As String In schemeGUIDs
+      For Each c As ExternSchemesDefinition.Customer In externSchemes.Customers
         Dim es As ExternSchemesDefinition.Customer.ExternScheme = c.ExternSchemes.Find(Function(x) x.SchemeGUID = guid)
         If es Is Nothing Then Continue For
         'found
@@ -243,7 +243,7 @@ Partial Class editor_licensing_licenseCalculation
   End Sub
 
   Private Class Rendering
-    Friend Shared Sub DrawPDFtIcon(ByVal tbl_pdfResults As Table, ByVal hardcopyGUID As String, ByVal year As Integer, ByVal month As Integer, ByVal customerDesc As String, ByVal schemeDesc As String)
+    Friend Shared Sub DrawPDFIcon(ByVal tbl_pdfResults As Table, ByVal hardcopyGUID As String, ByVal year As Integer, ByVal month As Integer, ByVal customerDesc As String, ByVal schemeDesc As String)
       Dim divResults As HtmlGenericControl
       tbl_pdfResults.CssClass = "tbl_PdfResults"
       If (tbl_pdfResults.Rows.Count = 0) Then tbl_pdfResults.Rows.Add(New TableRow())
@@ -652,7 +652,7 @@ Partial Class editor_licensing_licenseCalculation
                 guid = lrcFind.GUID
               End If
               'render even if found or added into db
-              If (guid > "") Then Rendering.DrawPDFtIcon(tbl_pdfResults, guid, y, m, cmb_customers.SelectedItem.Text, cmb_schemes.SelectedItem.Text)
+              If (guid > "") Then Rendering.DrawPDFIcon(tbl_pdfResults, guid, y, m, cmb_customers.SelectedItem.Text, cmb_schemes.SelectedItem.Text)
             Next
           Next
         End If

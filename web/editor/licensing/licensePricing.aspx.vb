@@ -67,7 +67,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
 
   Protected Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
     _initPage()  'important
-    LodaSchemes()
+    LoadSchemes()
   End Sub
 
   Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -94,7 +94,7 @@ Partial Public Class editor_licensing_licensePricing : Inherits System.Web.UI.Pa
     _rAjaxManager.AjaxSettings.AddAjaxSetting(rGrid, rGrid, _rAjaxLoadPanel)
   End Sub
 
-  Private Sub LodaSchemes()
+  Private Sub LoadSchemes()
     Dim pError As String = ""
     Dim pList = Queries2.Licensing.GetLicensePricingSchemes(pError)
     If pError > "" Then
